@@ -1,0 +1,6 @@
+using Janus.Windows.GridEX;
+
+namespace CalraVia.GalviVex.Gui.DynamicGrid.GridEx
+{
+    internal delegate void ColumnActionEventHandler(GridEXColumn theColumn);
+}

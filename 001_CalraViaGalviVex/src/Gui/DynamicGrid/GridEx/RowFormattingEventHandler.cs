@@ -1,0 +1,5 @@
+using Janus.Windows.GridEX;
+namespace CalraVia.GalviVex.Gui.DynamicGrid.GridEx
+{
+    internal delegate void RowFormattingEventHandler(RowLoadEventArgs e);
+}

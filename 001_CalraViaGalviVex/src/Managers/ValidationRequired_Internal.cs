@@ -1,0 +1,4 @@
+namespace CalraVia.GalviVex.Managers
+{
+    internal delegate void ValidationRequired_Internal();
+}

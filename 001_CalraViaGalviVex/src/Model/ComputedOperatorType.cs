@@ -1,0 +1,10 @@
+namespace CalraVia.GalviVex.Model
+{
+    internal enum ComputedOperatorType
+    {
+        sum,
+        diff,
+        concat,
+        unknown
+    }
+}

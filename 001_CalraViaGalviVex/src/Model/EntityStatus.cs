@@ -1,0 +1,9 @@
+namespace CalraVia.GalviVex.Model
+{
+    internal enum EntityStatus
+    {
+        Ok,
+        Error,
+        Warning
+    }
+}

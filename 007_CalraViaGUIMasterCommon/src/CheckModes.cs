@@ -1,0 +1,10 @@
+namespace CalraVia.GUIMasterCommon
+{
+    public enum CheckModes
+    {
+        All, 
+        NoCheck,
+        NoCheckPlus
+    };
+
+}

@@ -1,0 +1,9 @@
+namespace CalraVia.GUIMasterCommon
+{
+    public enum FolderAttributes
+    {
+        Temporary,
+        Permanent,
+        Session
+    }
+}

@@ -1,0 +1,17 @@
+using System;
+
+namespace CalraVia.GUIMasterCommon
+{
+    /// <summary>
+    /// Stato di salvataggio di un progetto
+    /// </summary>
+    [Flags]
+    public enum ProjectStatus
+    {
+        Undefined = 0x00,
+        NotSaved = 0x01,
+        Saved = 0x2,
+        Modified = 0x04
+        
+    }
+}

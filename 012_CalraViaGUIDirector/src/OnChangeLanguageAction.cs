@@ -1,0 +1,8 @@
+namespace CalraVia.GUIDirector
+{
+    internal enum OnChangeLanguageAction
+    {
+        Nothing,
+        ChangeDevice
+    }
+}

@@ -1,0 +1,13 @@
+namespace calravia.GUIMaster
+{
+    /// <summary>
+    /// Sezione GUIMaster
+    /// </summary>
+    public enum GUIMasterPanes
+    {
+        Unknown,
+        Searcher,
+        Validator,
+        Selector
+    }
+}

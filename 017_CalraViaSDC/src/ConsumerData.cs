@@ -1,0 +1,5 @@
+namespace CalraVia.SDC
+{
+    public delegate object GetDataForControlEventHandler(object arg);
+    public delegate bool TrySaveRequiredEventHandler();
+}

@@ -1,0 +1,4 @@
+namespace CalraVia.SDC.Manager
+{
+    internal delegate bool PageChangingEventHandler(int pageNumber);
+}

@@ -1,0 +1,9 @@
+namespace CalraVia.SDC.Manager
+{
+    public enum SDCMode
+    {
+        Undefined,
+        Static,
+        Dynamic
+    }
+}

@@ -1,0 +1,9 @@
+namespace CalraVia.SDC.Model
+{
+    internal enum WidthType
+    {
+        Fixed,
+        Percentuage,
+        Unknown
+    }
+}

@@ -1,0 +1,37 @@
+using System.Xml;
+
+namespace CalraVia.SVM.Model.RulesImplementation.DependencyRules
+{
+    /// <summary>
+    /// Dependency rule.
+    /// </summary>
+    internal class DependencyRule : DependencyBaseRule
+    {
+
+        /// <summary>
+        ///  Constructor.
+        /// </summary>
+        /// <param name="node">Normalized rule.</param>
+        internal DependencyRule(XmlNode node)
+            : base(node, RuleType.Dependency)
+        {
+
+        }
+
+        /// <summary>
+        /// True if masterLeaf doesn't exist or slaveLeaf exists.
+        /// </summary>
+        /// <param name="doc">Document on which execute to validaty check.</param>
+        /// <param name="slaveLeaf">Slave leaft xPath to check.</param>
+        /// <param name="masterLeaf">Master leaf xPath to check.</param>
+        /// <returns>Check result.</returns>
+        protected override bool Check(XmlDocument doc, string slaveLeaf, string masterLeaf)
+        {
+            if (!Rule.ExistLeaf(doc, masterLeaf))
+                return true;
+            if (Rule.ExistLeaf(doc, slaveLeaf))
+                return true;
+            return false;
+        }
+    }
+}

@@ -1,0 +1,33 @@
+using System.Xml;
+using CalraVia.SVM.Parser;
+
+namespace CalraVia.SVM.Model.RulesImplementation.ExistOnValueRules
+{
+    /// <summary>
+    /// Not Exist On Value rule.
+    /// </summary>
+    internal class NotExistOnValueRule : ExistOnValueBaseRule
+    {
+      
+        /// <summary>
+        ///  Constructor.
+        /// </summary>
+        /// <param name="n">node that defines rule.</param>
+        internal NotExistOnValueRule(XmlNode n)
+            : base(n, RuleType.NotExistOnValue)
+        {
+        }
+
+
+        /// <summary>
+        /// Checks that the leaf doesn't exist.
+        /// </summary>
+        /// <param name="doc">Document on which execute to validaty check.</param>
+        /// <param name="xPath">Leaf xPath to check.</param>
+        /// <returns>Check result.</returns>
+        protected override bool Check(XmlDocument doc, string xPath)
+        {
+            return !Rule.ExistLeaf(doc, xPath);
+        }
+    }
+}

@@ -1,0 +1,10 @@
+using System;
+
+namespace CalraVia.SVM.Utility
+{
+    enum AdditionalInfoType
+    {
+        Attribute,
+        SubNode
+    }
+}

@@ -1,0 +1,8 @@
+namespace CalraVia.SVM.Utility
+{
+    enum SubstringOperation
+    {
+        FromStartToEnd = 1,
+        FromEndToStart = 2
+    }
+}
