@@ -1,0 +1,10 @@
+namespace CalraVia.Pelsario.ServerMD
+{
+    /// <summary>
+    /// Context in which a Pelsario device is driven (012 PelsarioManagerMD sets Normal on the MultiDeviceInfo).
+    /// </summary>
+    public enum DeviceContext
+    {
+        Normal = 0
+    }
+}
