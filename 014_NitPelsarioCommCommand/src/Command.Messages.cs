@@ -36,7 +36,12 @@ namespace Nit.Pelsario.Comm.Command
 		/// <summary>
 		/// Sonde externe
 		/// </summary>
-		ExternalProbe
+		ExternalProbe,
+
+		/// <summary>
+		/// No device
+		/// </summary>
+		None = 0xFF
 	}
 
 	/// <summary>
@@ -57,7 +62,12 @@ namespace Nit.Pelsario.Comm.Command
 		/// <summary>
 		/// Message destiné à l'automate ambiance.
 		/// </summary>
-		AMB = 0x0E
+		AMB = 0x0E,
+
+		/// <summary>
+		/// Destination not known
+		/// </summary>
+		Unknown = 0xFF
 	}
 
 	/// <summary>
@@ -102,7 +112,22 @@ namespace Nit.Pelsario.Comm.Command
 		/// <summary>
 		/// Tele-surveillance (0x06)
 		/// </summary>
-		Telerescue = 0x06
+		Telerescue = 0x06,
+
+		/// <summary>
+		/// Alarm zone (0x07)
+		/// </summary>
+		AlarmZone = 0x07
+	}
+
+	/// <summary>
+	/// Frame type (FT)
+	/// </summary>
+	public enum FieldFTEnum : byte
+	{
+		Execute = 0x7D,
+		Ask = 0x7E,
+		Response = 0x7F
 	}
 
 	/// <summary>

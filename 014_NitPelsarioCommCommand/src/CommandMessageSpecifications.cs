@@ -3,9 +3,6 @@ using System.Runtime.InteropServices;
 using Nit.Pelsario.ByteArrayEditor;
 
 
-using IParse = Nit.Pelsario.ByteArrayEditor.IParse;
-using ParseError = Nit.Pelsario.ByteArrayEditor.ParseError;
-using LogFile = Nit.Pelsario.ByteArrayEditor.LogFile;
 
 
 namespace Nit.Pelsario.Comm.Command

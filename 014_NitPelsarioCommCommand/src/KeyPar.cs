@@ -54,7 +54,7 @@ namespace Nit.Pelsario.Comm.Command
         }
 
         [System.Runtime.InteropServices.DispId(43)]
-        public new byte[] FieldINFO
+        public new virtual byte[] FieldINFO
         {
             get
             {

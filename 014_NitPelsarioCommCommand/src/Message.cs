@@ -74,7 +74,7 @@ namespace Nit.Pelsario.Comm.Command
 		[Editor(
 		typeof(Nit.Pelsario.ByteArrayEditor.ByteArrayEditor),
 		typeof(System.Drawing.Design.UITypeEditor))]
-		public byte[] FieldINFO
+		public virtual byte[] FieldINFO
 		{
 			get
 			{
@@ -149,7 +149,7 @@ namespace Nit.Pelsario.Comm.Command
 		}
 
 		[DispId(18)]
-		public string ToString()
+		public override string ToString()
 		{
 			return "Message";
 		}
