@@ -7,7 +7,6 @@ using CalraVia.Core.Resources;
 using CalraVia.GUI.PlantManager.Model;
 using CalraVia.GUIMasterCommon;
 using calravia.GUIMaster.Common;
-using BTLocalizer;
 using System.IO;
 using CalraVia.Core.Utils;
 using CalraVia.SVM.Model;

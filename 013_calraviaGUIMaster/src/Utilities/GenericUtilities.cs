@@ -12,7 +12,6 @@ using CalraVia.GUI.DeviceSelector;
 using CalraVia.GUI.PlantManager;
 using CalraVia.GUI.Template.v2;
 using CalraVia.GUI.UPNPSearcher;
-using GUIMasterCommon;
 using CalraVia.GUIMasterCommon;
 using CalraVia.SDC;
 using CalraVia.BTValidityManagerWpf;

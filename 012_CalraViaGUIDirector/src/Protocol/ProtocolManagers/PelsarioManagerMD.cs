@@ -2,7 +2,6 @@ using CalraVia.Protocol.ProtocolManager.Model;
 using System.Windows;
 using CalraVia.Pelsario.ServerMD;
 using CalraVia.Protocol.ProtocolManager.Exceptions;
-using ClassXSchema;
 using CalraVia.GUIDirector.Managers;
 
 namespace CalraVia.GUIDirector.Protocol.ProtocolManagers
