@@ -87,6 +87,8 @@ namespace CalraVia.GUIMasterCommon
                 _foldersDB.Add(newFolder.FolderType, newFolder);
                 newFolder = new Folder(FolderTypes.LogFolder, Path.Combine(MyDocumentsFolder, "log"), FolderAttributes.Permanent);
                 _foldersDB.Add(newFolder.FolderType, newFolder);
+                newFolder = new Folder(FolderTypes.AppData, AppDataFolder, FolderAttributes.Permanent);
+                _foldersDB.Add(newFolder.FolderType, newFolder);
 
                 _inited = true;
             }

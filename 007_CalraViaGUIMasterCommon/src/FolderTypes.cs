@@ -15,6 +15,7 @@ namespace CalraVia.GUIMasterCommon
         IniFolder = 0x8, // from now the Ini folder become global for the entire application
         LpzContent = 0x10,
         ProtocolTmp = 0x20,
+        AppData = 0x40, // The application data folder itself
         CfgRestore = 0x80,
         GuiTemplateWorkingFolder = 0x100,
         GuiTemplateWorkingFolderLocalizer = 0x200,
@@ -24,6 +25,16 @@ namespace CalraVia.GUIMasterCommon
         ModbasXmlFilePath = 0x4000,
         ExchangeFolder = 0x8000,
         PlantDataFolder = 0x10000,
-        PluginsDataRepository = 0x0800000 // It is a static list of plugins with its data
+        PluginsDataRepository = 0x0800000, // It is a static list of plugins with its data
+
+        // Names used by the director, the protocol helpers and the SDC
+        tmp = TemporaryFolder,
+        Tmp = TemporaryFolder,
+        Logs = LogFolder,
+        IniTes = IniFolder,
+        LocalizedStringsT1 = GuiTemplateWorkingFolderLocalizer,
+        ThemePath = SkinsRepository,
+        SkinRepo = SkinsRepository,
+        UserThemes = SkinContentFolder
     }
 }

@@ -15,6 +15,12 @@ namespace CalraVia.GUIMasterCommon
         Sdc = 1,
 
         // The Project & plant manager visual mode
-        ProjectAndPlantManager = 2
+        ProjectAndPlantManager = 2,
+
+        // Names used by the director and the GUIMaster
+        Modult = Sdc,
+        NoDevice = Nothing,
+        HP050 = ProjectAndPlantManager,
+        PPMananger = ProjectAndPlantManager
     }
 }

@@ -17,6 +17,18 @@ namespace CalraVia.GUIMasterCommon
         Info = 0x40,
         CsvExport = 0x80,
         MatricialDigitalOperations    = 0x100,
-        PlantManagerAndSearcher       = 0x200
+        PlantManagerAndSearcher       = 0x200,
+
+        // Names used by the director (appParams menus and bars)
+        None                          = 0x0,
+        FileMenu                      = ProjectOperations,
+        ToolsMenu                     = DeviceOperations,
+        PrintToFile                   = PrintToFileOperation,
+        Import                        = BabelFishImportOperation,
+        ModbusBar                     = ModBusOperations,
+        LanguageBar                   = Languages,
+        InfoPanel                     = Info,
+        MatricialBar                  = MatricialDigitalOperations,
+        PPManagerBar                  = PlantManagerAndSearcher
     }
 }
