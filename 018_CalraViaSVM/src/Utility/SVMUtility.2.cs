@@ -3,7 +3,6 @@ using System.Xml;
 using System.Collections.Generic;
 using CalraVia.Core.Exceptions;
 using CalraVia.SVM.Model.RulesImplementation;
-using CalraVia.SVM.Model.ValidationTypes;
 using CalraVia.SVM.Model;
 using System.Linq;
 

@@ -1,9 +1,6 @@
 using CalraVia.SVM.Model.RulesImplementation.ValueDependencyRules;
 using CalraVia.SVM.Model.RulesImplementation.ValueDependencyRules.DynamicValueDependencyRules;
 using CalraVia.SVM.Model.RulesImplementation.ValueDependencyRules.ConditionedDynamicValueDependencyRules;
-using CalraVia.SVM.Model.RulesImplementation.ValueDependencyRules.ExistValueRules;
-using CalraVia.SVM.Model.RulesImplementation.AddressesOverlapRule;
-using CalraVia.SVM.Model.RulesImplementation.MultiProjectAddressOverlapRule;
 using Debug = System.Diagnostics.Debug;
 using CalraVia.SVM.Localization;
 using CalraVia.Core.Validation.ProjectsValidity;

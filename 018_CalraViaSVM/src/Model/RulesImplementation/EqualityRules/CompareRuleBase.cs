@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Xml;
 using CalraVia.SVM.Utility;
 using CalraVia.SVM.Parser;
-using CalraVia.SVM.Exceptions;
 using CalraVia.SVM.Model;
 using System.Collections;
 using CalraVia.Core.Validation.ProjectsValidity;

@@ -90,7 +90,7 @@ namespace CalraVia.SVM.Model.RulesImplementation.RangeRules
         /// </summary>
         /// <param name="info">Items that check</param>
         /// <returns>Range.</returns>
-        protected virtual Range CreateRange(DynamicValidationInfos info)
+        protected override Range CreateRange(DynamicValidationInfos info)
         {
             ulong lbFound = GetBound(info.Id, _lowerBounds);
             ulong ubFound = GetBound(info.Id, _upperBounds);
@@ -104,7 +104,7 @@ namespace CalraVia.SVM.Model.RulesImplementation.RangeRules
         /// Reads bounds values.
         /// </summary>
         /// <param name="doc">Document from which read the values.</param>
-        protected virtual void ReadBoundValues(XmlDocument doc)
+        protected override void ReadBoundValues(XmlDocument doc)
         {
             _lowerBounds = SVMUtility.RetrieveValues(doc, _lowerBoudLeaf);
             _upperBounds = SVMUtility.RetrieveValues(doc, _upperBoudLeaf);
