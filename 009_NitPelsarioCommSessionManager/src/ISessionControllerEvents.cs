@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 
-using Nit.Pelsario.Comm.Core.Core;
+using static Nit.Pelsario.Comm.Core.Core;
 
 namespace Nit.Pelsario.Comm.SessionManager
 {

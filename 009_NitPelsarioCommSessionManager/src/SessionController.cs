@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 using System.Xml;
 using System.Collections.Generic;
 
-using Nit.Pelsario.Comm.Core.Core;
+using static Nit.Pelsario.Comm.Core.Core;
 using Nit.Pelsario.Comm.Command;
 
 namespace Nit.Pelsario.Comm.SessionManager

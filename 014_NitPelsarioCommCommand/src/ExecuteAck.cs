@@ -18,7 +18,7 @@ namespace Nit.Pelsario.Comm.Command
 	///	</remarks>
 	[Guid("0BCEF91E-C79E-4778-9208-07DABEEF0A5D")]
 	[ClassInterface(ClassInterfaceType.AutoDual)]
-	public class ExecuteAck : Ack
+	public class ExecuteAck : Ack, IMessage, IParse
 	{
 		#region Constructors
 		public ExecuteAck():base()

@@ -18,7 +18,7 @@ namespace Nit.Pelsario.Comm.Command
 	///	</remarks>
 	[Guid("465452E9-5B45-4690-A64F-65203B888870")]
 	[ClassInterface(ClassInterfaceType.AutoDual)]
-	public class ExecuteAckCont : Ack
+	public class ExecuteAckCont : Ack, IMessage, IParse
 	{
 		#region Constructors
 		public ExecuteAckCont():base()

@@ -11,7 +11,7 @@ namespace Nit.Pelsario.Comm.Command
 	/// <summary>
 	/// Summary description for ExecuteNack.
 	/// </summary>
-	public class ExecuteNack : Nack
+	public class ExecuteNack : Nack, IMessage, IParse
 	{
 		public ExecuteNack()
 		{

@@ -11,7 +11,7 @@ namespace Nit.Pelsario.Comm.Command
 	/// <summary>
 	/// Summary description for ExecuteNackEx.
 	/// </summary>
-	public class ExecuteNackEx : Nack
+	public class ExecuteNackEx : Nack, IMessage, IParse
 	{
 		#region Constructors
 
