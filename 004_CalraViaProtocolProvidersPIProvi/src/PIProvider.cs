@@ -5,7 +5,6 @@ using PIProviderLowLevel;
 using CalraVia.Protocol.ServicePackManager;
 using CalraVia.Protocol.ServicePackManager.Providers;
 using CalraVia.Core.Utils;
-using CalraVia.Core.Utils.Commandline;
 using System.Threading;
 using CalraVia.Core.Logging;
 using CalraVia.Core.Exceptions;
