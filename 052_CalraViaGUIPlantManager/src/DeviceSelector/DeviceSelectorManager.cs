@@ -15,7 +15,8 @@ namespace CalraVia.GUI.DeviceSelector
     {
         #region Private Members
         private readonly List<Device> _deviceTypes;
-        private DeviceSelectorUserControl _deviceSelectorGUI;
+        // object, not the WPF type: Mono (no WPF) loads the class only when its fields' types load
+        private object _deviceSelectorGUI;
         #endregion
 
         /// <summary>
@@ -37,7 +38,7 @@ namespace CalraVia.GUI.DeviceSelector
             {
                 if (_deviceSelectorGUI == null)
                     _deviceSelectorGUI = new DeviceSelectorUserControl(this);
-                return _deviceSelectorGUI;
+                return (DeviceSelectorUserControl)_deviceSelectorGUI;
             }
         }
 

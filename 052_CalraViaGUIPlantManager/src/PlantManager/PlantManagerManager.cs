@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
+using System.Runtime.CompilerServices;
 using CalraVia.GUI.PlantManager.GUI;
 using CalraVia.GUI.PlantManager.Model;
 
@@ -24,7 +25,8 @@ namespace CalraVia.GUI.PlantManager
         #region Private Members
         private readonly ObservableCollection<Device> _devices = new ObservableCollection<Device>();
         private readonly List<Device> _selectedDevices = new List<Device>();
-        private BTPlantManagerGUI _btPlantManagerGUI;
+        // object, not the WPF type: Mono (no WPF) loads the class only when its fields' types load
+        private object _btPlantManagerGUI;
         #endregion
 
         #region Events
@@ -49,7 +51,7 @@ namespace CalraVia.GUI.PlantManager
             {
                 if (_btPlantManagerGUI == null)
                     _btPlantManagerGUI = new BTPlantManagerGUI(this);
-                return _btPlantManagerGUI;
+                return (BTPlantManagerGUI)_btPlantManagerGUI;
             }
         }
 
@@ -94,7 +96,7 @@ namespace CalraVia.GUI.PlantManager
             List<Device> selection = select ? new List<Device>(_devices) : new List<Device>();
             SetSelection(selection);
             if (_btPlantManagerGUI != null)
-                _btPlantManagerGUI.ShowSelection();
+                ShowSelectionOnPanel();
         }
         #endregion
 
@@ -121,6 +123,13 @@ namespace CalraVia.GUI.PlantManager
         #endregion
 
         #region Private Methods
+        // apart from SelectAll, so that Mono (no WPF) compiles SelectAll without the WPF type
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private void ShowSelectionOnPanel()
+        {
+            ((BTPlantManagerGUI)_btPlantManagerGUI).ShowSelection();
+        }
+
         private DeviceSelectionMode GetDeviceSelectionMode()
         {
             switch (_selectedDevices.Count)

@@ -24,7 +24,8 @@ namespace CalraVia.GUI.UPNPSearcher
         #region Private Members
         private readonly List<Device> _deviceTypes;
         private List<Device> _devices = new List<Device>();
-        private UPNPSearcherUserControl _upnpSearcherUserControlGUI;
+        // object, not the WPF type: Mono (no WPF) loads the class only when its fields' types load
+        private object _upnpSearcherUserControlGUI;
         #endregion
 
         /// <summary>
@@ -54,7 +55,7 @@ namespace CalraVia.GUI.UPNPSearcher
             {
                 if (_upnpSearcherUserControlGUI == null)
                     _upnpSearcherUserControlGUI = new UPNPSearcherUserControl(this);
-                return _upnpSearcherUserControlGUI;
+                return (UPNPSearcherUserControl)_upnpSearcherUserControlGUI;
             }
         }
 
