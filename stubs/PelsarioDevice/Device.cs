@@ -10,7 +10,7 @@ using Nit.Pelsario.Comm.Serial;
 
 namespace PelsarioDevice
 {
-    public sealed class PelsarioDevice : IDisposable
+    public sealed class Device : IDisposable
     {
         private const byte EXECUTE = 0x7D;
         private const byte ASK = 0x7E;
@@ -24,7 +24,7 @@ namespace PelsarioDevice
         public List<SerialIO.MessageDataStruct> Received { get; } = new List<SerialIO.MessageDataStruct>();
 
         /// <summary>Answers on <paramref name="portPath"/> (the device's end of the line).</summary>
-        public PelsarioDevice(string portPath)
+        public Device(string portPath)
         {
             _link.OnInternalDataReceived += Answer;
             if (!_link.OpenConnection(portPath, null))
@@ -108,7 +108,7 @@ namespace PelsarioDevice
         /// <summary>Usage: PelsarioDevice &lt;port path&gt;; answers until it is stopped.</summary>
         public static void Main(string[] args)
         {
-            new PelsarioDevice(args[0]);
+            new Device(args[0]);
             Console.WriteLine("Pelsario device stand-in on {0}", args[0]);
             System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
         }
