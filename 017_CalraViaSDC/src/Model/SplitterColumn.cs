@@ -2,7 +2,6 @@ using System;
 using System.Xml;
 using CalraVia.Core.Exceptions;
 using CalraVia.SDC.Localization;
-using CalraVia.SDC.Model.Utility;
 using CalraVia.SDC.Utility;
 
 // ReSharper disable once CheckNamespace

@@ -9,7 +9,6 @@ using CalraVia.GUI.Template.v2;
 using CalraVia.Core;
 using CalraVia.Core.Exceptions;
 using CalraVia.Core.Resources;
-using CalraVia.Core.Serialization;
 
 using CalraVia.SdcComponent;
 using CalraVia.SdcComponent.Interfaces;
