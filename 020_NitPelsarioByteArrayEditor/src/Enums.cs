@@ -50,7 +50,7 @@ namespace Nit.Pelsario.ByteArrayEditor
     }
 
     /// <summary>
-    /// PD[0]: up to 4 it counts the INFO bytes; 5 and 6 are data pages followed by a 16-bit INFO length.
+    /// PD[0]: up to 4 it counts the INFO bytes; 5 is a data page, followed by a 16-bit INFO length.
     /// </summary>
     public enum TypeParEx : byte
     {
@@ -60,6 +60,6 @@ namespace Nit.Pelsario.ByteArrayEditor
         MSGASKTEXT = 0x02,
         MSKGETECODE = 0x03,
         MSGRESPTEXT = 0x05,
-        MSGRESPTEXTEX = 0x06
+        MSGRESPTEXTEX = 0x05
     }
 }

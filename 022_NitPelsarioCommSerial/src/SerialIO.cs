@@ -9,9 +9,9 @@ namespace Nit.Pelsario.Comm.Serial
     /// <summary>
     /// Link layer of the device over a serial port. A frame (FT FC PD INFO FCS) goes on the line as
     /// SOM, its bytes with SOM, EOM and ESC escaped (ESC, byte ^ 0x20), EOM. On receipt the fields are
-    /// split again: FC has 2 bytes when it starts with 0xF0; PD has 1 byte, 3 when PD[0] is a data page
-    /// (5, 6: 16-bit length follows), 5 when PD[0] is 7 (32-bit length), 2 more when PD[0] has the block
-    /// flag 0x10 (blocks left); FCS is the last 2 bytes, INFO what lies between.
+    /// split again: FC has 2 bytes when it starts with 0xF0; PD has 1 byte, 3 when PD[0] is 5 (data page,
+    /// 16-bit length follows), 5 when PD[0] is 7 (32-bit length), 2 more when PD[0] has the block flag
+    /// 0x10 (blocks left); FCS is the last 2 bytes, INFO what lies between.
     /// Bytes are read on an own thread: SerialPort.DataReceived is not raised by Mono on Linux.
     /// </summary>
     public class SerialIO
@@ -187,7 +187,7 @@ namespace Nit.Pelsario.Comm.Serial
             if (frame.Length > 1 + fcLength)
             {
                 byte type = (byte)(frame[1 + fcLength] & 0x0F);
-                pdLength = (type == 7 ? 5 : type >= 5 ? 3 : 1) + ((frame[1 + fcLength] & 0x10) != 0 ? 2 : 0);
+                pdLength = (type == 7 ? 5 : type == 5 ? 3 : 1) + ((frame[1 + fcLength] & 0x10) != 0 ? 2 : 0);
             }
             int infoLength = frame.Length - 1 - fcLength - pdLength - 2;
             if (pdLength == 0 || infoLength < 0)
