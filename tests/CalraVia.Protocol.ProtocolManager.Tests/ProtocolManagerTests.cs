@@ -1,0 +1,182 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using CalraVia.Core.FileManagement;
+using CalraVia.Core.Utils;
+using CalraVia.Protocol.ProtocolManager.Model;
+using PIDevice;
+using TestSupport;
+using Xunit;
+
+namespace CalraVia.Protocol.ProtocolManager.Tests
+{
+    /// <summary>
+    /// The operations as the director's protocol helpers launch them, against the device
+    /// stand-ins: a network device (FTP on 127.0.0.1) and a PI device on a serial line.
+    /// </summary>
+    public sealed class ProtocolManagerTests : IDisposable
+    {
+        private static readonly string Here = Path.GetDirectoryName(typeof(ProtocolManagerTests).Assembly.Location);
+        private readonly string _work = Path.Combine(Path.GetTempPath(), "pm-" + Guid.NewGuid().ToString("N"));
+        private readonly string _deviceFolder;
+        private readonly string _tmp;
+        private Process _ftp;
+
+        public ProtocolManagerTests()
+        {
+            _deviceFolder = Path.Combine(_work, "device");
+            _tmp = Path.Combine(_work, "tmp");
+            Directory.CreateDirectory(_deviceFolder);
+            Directory.CreateDirectory(_tmp);
+        }
+
+        public void Dispose()
+        {
+            if (_ftp != null && !_ftp.HasExited)
+                _ftp.Kill();
+            BTUtil.SafeDeleteDirectory(_work);
+        }
+
+        private int StartNetworkDevice()
+        {
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            _ftp = Process.Start(new ProcessStartInfo("/usr/bin/python3",
+                $"{Path.Combine(Here, "btesu_device.py")} {port} {_deviceFolder} upl:upl-pwd dwn:dwn-pwd fw:fw-pwd")
+            { UseShellExecute = false, RedirectStandardOutput = true });
+            Assert.Equal("ready", _ftp.StandardOutput.ReadLine());
+            return port;
+        }
+
+        private BTESUSingleDeviceInfo NetworkDevice(int port, string uploadPassword = "upl-pwd")
+        {
+            var device = new BTESUSingleDeviceInfo { IpAddress = "127.0.0.1", FtpPort = port };
+            device.SetPasswords("conf-pwd", "sp-pwd", "upl", uploadPassword, "dwn", "dwn-pwd", "fw", "fw-pwd", "", "", "", "");
+            return device;
+        }
+
+        private bool Launch(SingleDeviceInfo device, ProtocolOperationInfo operation)
+        {
+            device.AddOperation(operation);
+            var mdev = new MultiDeviceInfo { ManagedProtocolProvider = device is BTESUSingleDeviceInfo ? ManagedProtocolProvider.BTESU : ManagedProtocolProvider.PELSARIO };
+            mdev.AddDevice(device);
+            var manager = new ProtocolManager();
+            manager.CurrentProtocolProvider.ComPortNum = 41;
+            bool result;
+            manager.LaunchGUI(null, null, "CalraVia_Configurator", "en", "CalraVia", _tmp, mdev, UPNPSelectionMode.NOT_VISIBLE,
+                _tmp, 0, "UTC", 0, false, true, out result);
+            return result;
+        }
+
+        [Fact]
+        public void Upload_BringsTheDeviceConfigurationIntoTheTemporaryFolder()
+        {
+            File.WriteAllText(Path.Combine(_deviceFolder, "conf.zip"), "configuration");
+            File.WriteAllText(Path.Combine(_deviceFolder, "skin.xtz"), "extra");
+            var operation = new ProtocolOperationInfo(OperationType.START_UPLOAD,
+                new List<BTFileInfo> { new BTFileInfo { ExtraXmlInfo = new ExtraXmlInfo { Dir = "skin" } } }, 5000)
+            { CodeBaseForUploadedFiles = _tmp };
+
+            Assert.True(Launch(NetworkDevice(StartNetworkDevice()), operation), operation.ErrorMessage);
+
+            BTFileInfo conf = operation.FileListRx.Single(f => f.FileType == BTFileInfo.BTFileType.ConfigurationType);
+            Assert.Equal(Path.Combine(_tmp, "conf.zip"), conf.FullPath);
+            Assert.Equal("configuration", File.ReadAllText(conf.FullPath));
+            Assert.Equal("extra", File.ReadAllText(operation.FileListRx.Single(f => f.ExtraXmlInfo.Dir == "skin").FullPath));
+        }
+
+        [Fact]
+        public void Download_PutsTheFilesHandedInOnTheDevice()
+        {
+            string conf = Path.Combine(_tmp, "conf.zip");
+            File.WriteAllText(conf, "new configuration");
+            var operation = new ProtocolOperationInfo(OperationType.START_DOWNLOAD) { FileListTx = new List<BTFileInfo> { new BTFileInfo(conf, "conf-pwd") } };
+
+            Assert.True(Launch(NetworkDevice(StartNetworkDevice()), operation), operation.ErrorMessage);
+
+            Assert.Equal("new configuration", File.ReadAllText(Path.Combine(_deviceFolder, "conf.zip")));
+        }
+
+        [Fact]
+        public void DeviceInfo_ComesBackToTheCaller()
+        {
+            File.WriteAllText(Path.Combine(_deviceFolder, "info.xml"),
+                "<info><deviceFriendlyName>Entrance panel</deviceFriendlyName><firmwareVersion>2.1.0</firmwareVersion>" +
+                "<dwnRange>1-3</dwnRange><uplRange>1-4</uplRange><updRange>2-5</updRange><protocol>2</protocol></info>");
+            BTESUSingleDeviceInfo device = NetworkDevice(StartNetworkDevice());
+
+            Assert.True(Launch(device, new ProtocolOperationInfo(OperationType.START_GET_DEVICE_INFO)));
+
+            Assert.Equal("Entrance panel", device.DeviceInformations.DeviceFriendlyName);
+            Assert.Equal("2.1.0", device.DeviceInformations.FirmwareVersion);
+            Assert.Equal("1-4", device.DeviceInformations.UplRange);
+            Assert.Equal(2, device.DeviceInformations.ProtocolInt);
+        }
+
+        [Fact]
+        public void WrongPassword_FailsTheOperationAndSaysSo()
+        {
+            File.WriteAllText(Path.Combine(_deviceFolder, "conf.zip"), "configuration");
+            var operation = new ProtocolOperationInfo(OperationType.START_UPLOAD, new List<BTFileInfo>(), 5000) { CodeBaseForUploadedFiles = _tmp };
+
+            Assert.False(Launch(NetworkDevice(StartNetworkDevice(), "wrong"), operation));
+
+            Assert.Contains("refused the login of upl", operation.ErrorMessage);
+            Assert.Empty(operation.FileListRx);
+        }
+
+        private static string HexRecord(int address, int type, byte[] data)
+        {
+            var bytes = new List<byte> { (byte)data.Length, (byte)(address >> 8), (byte)address, (byte)type };
+            bytes.AddRange(data);
+            bytes.Add((byte)(-bytes.Sum(b => b) & 0xFF));
+            return ":" + string.Concat(bytes.Select(b => b.ToString("X2")));
+        }
+
+        [Fact]
+        public void FirmwareUpdate_RunsThePIProviderTheServicePackNamesOnTheSerialDevice()
+        {
+            byte[] image = Enumerable.Range(0, 16).Select(i => (byte)(0x10 + i)).ToArray();
+            string pack = Path.Combine(_work, "pack");
+            Directory.CreateDirectory(pack);
+            File.WriteAllText(Path.Combine(pack, "servicepack.xml"),
+                "<device><provider>PIProvider</provider><PIProviderARTType>1</PIProviderARTType><PIProviderBrandType>1</PIProviderBrandType>" +
+                "<PIProviderPICBootModeType>1</PIProviderPICBootModeType><PIProviderProtPI_OpenPortCOMBaudRate>9600</PIProviderProtPI_OpenPortCOMBaudRate>" +
+                "<PIProviderCfgIniFileName>PICCFG.INI</PIProviderCfgIniFileName><PIProviderStopAfterDisconnectPIC>true</PIProviderStopAfterDisconnectPIC>" +
+                "<PIProviderStopIfMsgDeviceNotReady>true</PIProviderStopIfMsgDeviceNotReady><PIProviderPICDeviceName>PIC18F452</PIProviderPICDeviceName>" +
+                "<PIProviderPICDeviceCode>1</PIProviderPICDeviceCode></device>");
+            File.WriteAllText(Path.Combine(pack, "PICCFG.INI"),
+                "[GENERALE]\nBAUD=9600\n[PIC18FBOOT]\nCommTimeOut=2000\ndevicemode=1\nmaxretry=3\n" +
+                "[PIC18F452]\npmrangelow=000200\npmrangehigh=00023F\neerangelow=F00000\neerangehigh=F000FF\n" +
+                "usrrangelow=200000\nusrrangehigh=200007\ncfgrangelow=300000\ncfgrangehigh=30000D\n" +
+                "bytesperaddr=1\nmaxpacketsize=64\neraseblock=64\nreadblock=1\nwriteblock=8\ndevicetype=1\n");
+            File.WriteAllText(Path.Combine(pack, "FIRMWARE.HEX"), HexRecord(0x200, 0, image) + "\n" + HexRecord(0, 1, new byte[0]) + "\n");
+            string servicePack = Path.Combine(_work, "servicepack.zip");
+            BTUtil.Zip(servicePack, "sp-pwd", pack, "*");
+
+            using (var line = new PtyPair("COM41"))
+            using (var device = new PIDeviceStandIn(line.PeerPath))
+            {
+                string port = Path.Combine(Here, "COM41");
+                File.Delete(port);
+                Process.Start("ln", $"-s {line.PortPath} {port}").WaitForExit();
+                Environment.CurrentDirectory = Here;
+                var pelsario = new PELSARIOSingleDeviceInfo { ServicePackFullPath = servicePack, ServicePackPassword = "sp-pwd" };
+                var operation = new ProtocolOperationInfo(OperationType.START_FW_UPDATE, new List<BTFileInfo>(), 5000);
+
+                Assert.True(Launch(pelsario, operation), operation.ErrorMessage);
+
+                Assert.True(device.BootKickSeen);
+                Assert.Equal(2, device.ErasedBlocks);
+                Assert.Equal(image, Enumerable.Range(0x200, 16).Select(a => device.Flash[a]).ToArray());
+                File.Delete(port);
+            }
+        }
+    }
+}
