@@ -1,3 +1,5 @@
+using System.Collections.Generic;
+
 namespace CalraVia.Core.ParametersManagement
 {
     /// <summary>
@@ -7,5 +9,14 @@ namespace CalraVia.Core.ParametersManagement
     /// </summary>
     public class ParametersTree
     {
+        public ParametersTree()
+        {
+            NodesTreeWithCategoriesAndParameters = new List<GenericTreeItem>();
+        }
+
+        /// <summary>
+        /// The categories and parameters as a tree (first item: the root)
+        /// </summary>
+        public List<GenericTreeItem> NodesTreeWithCategoriesAndParameters { get; set; }
     }
 }
