@@ -56,7 +56,7 @@ namespace CalraVia.Protocol.Providers.AccessProvider {
             try
             {
 
-                string motFullFilename = ServicePackManager.GetFilePathname(spProvider, zipFileFullPath, zipPassword, destinationFolder, canRemoveAndCreateDestFolder, searchMotName);
+                string motFullFilename = ServicePackManager.ServicePackManager.GetFilePathname(spProvider, zipFileFullPath, zipPassword, destinationFolder, canRemoveAndCreateDestFolder, searchMotName);
 
                 createContextForUpdate();
 

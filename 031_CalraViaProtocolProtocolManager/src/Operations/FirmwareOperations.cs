@@ -8,8 +8,10 @@ namespace CalraVia.Protocol.ProtocolManager.Operations
 {
     /// <summary>
     /// A firmware update from a service pack. The pack's servicepack.xml names, under
-    /// device/provider, the provider that writes a device on a serial line (PIProvider); a pack
-    /// without one goes to a network device as files (BTESU).
+    /// device/provider, the provider that writes a device on a serial line (PIProvider,
+    /// SecurityAccessThermoProvider, AccessProvider; for the last two device/searchName names the
+    /// .mot file and device/servicePackProvider the pack's layout); a pack without one goes to a
+    /// network device as files (BTESU).
     /// </summary>
     internal static class FirmwareOperations
     {
@@ -25,14 +27,13 @@ namespace CalraVia.Protocol.ProtocolManager.Operations
                 device.ServicePackFullPath, servicePackPassword, packFolder, true, null);
 
             string manifest = Path.Combine(packFolder, ManifestFileName);
-            string provider = null;
+            var doc = new XmlDocument();
             if (File.Exists(manifest))
-            {
-                var doc = new XmlDocument();
                 doc.Load(manifest);
-                XmlNode node = doc.SelectSingleNode("device/provider");
-                provider = node == null ? null : node.InnerText.Trim();
-            }
+            string provider = Value(doc, "device/provider");
+            string searchName = Value(doc, "device/searchName");
+            ServicePackProvider layout = Value(doc, "device/servicePackProvider") == "ICOMMPASS" ? ServicePackProvider.ICOMMPASS : ServicePackProvider.FileSystem;
+            int comPort = manager.CurrentProtocolProvider.ComPortNum;
 
             string destinationFolder = Path.Combine(tmpFolder, "firmware");
             switch (provider)
@@ -43,7 +44,21 @@ namespace CalraVia.Protocol.ProtocolManager.Operations
                     pi.ErrorMsgToCaller += (id, value, max) => manager.Progress(value, max);
                     pi.AskingIfContinueToCaller += (id, msg) => manager.AskIfContinue(msg);
                     pi.UpdateFirmware(ServicePackProvider.FileSystem, device.ServicePackFullPath, servicePackPassword,
-                        destinationFolder, true, manifest, logLevel, manager.CurrentProtocolProvider.ComPortNum, false);
+                        destinationFolder, true, manifest, logLevel, comPort, false);
+                    break;
+                case "SecurityAccessThermoProvider":
+                    var sat = new CalraVia.Protocol.Providers.SecurityAccessThermoProvider.SecurityAccessThermoProvider();
+                    sat.Logging += (level, msg) => manager.Report(msg);
+                    sat.ErrorMsgToCaller += (id, value, max) => manager.Progress(value, max);
+                    sat.AskingIfContinueToCaller += (id, msg) => manager.AskIfContinue(msg);
+                    sat.UpdateFirmware(layout, device.ServicePackFullPath, servicePackPassword, destinationFolder, true, searchName, comPort, false);
+                    break;
+                case "AccessProvider":
+                    var access = new CalraVia.Protocol.Providers.AccessProvider.AccessProvider();
+                    access.Logging += (level, msg) => manager.Report(msg);
+                    access.ErrorMsgToCaller += (id, value, max) => manager.Progress(value, max);
+                    access.AskingIfContinueToCaller += (id, msg) => manager.AskIfContinue(msg);
+                    access.UpdateFirmware(layout, device.ServicePackFullPath, servicePackPassword, destinationFolder, true, searchName, comPort, false);
                     break;
                 case null:
                     BTESUSingleDeviceInfo btesu = device as BTESUSingleDeviceInfo;
@@ -54,6 +69,12 @@ namespace CalraVia.Protocol.ProtocolManager.Operations
                 default:
                     throw new BTException(BTException.glcErrInvalDevConfigParam, "Unknown firmware provider " + provider);
             }
+        }
+
+        private static string Value(XmlDocument doc, string xpath)
+        {
+            XmlNode node = doc.SelectSingleNode(xpath);
+            return node == null ? null : node.InnerText.Trim();
         }
     }
 }
