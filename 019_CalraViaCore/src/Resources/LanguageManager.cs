@@ -25,7 +25,8 @@ namespace CalraVia.Core.Resources
         public static TxtResourceManager InitLanguage(string resNamespace, string resName, string lang)
         {
             Assembly caller = Assembly.GetCallingAssembly();
-            return InitLanguage(caller, resNamespace, resName, lang, Path.GetDirectoryName(caller.Location));
+            string dir = String.IsNullOrEmpty(caller.Location) ? null : Path.GetDirectoryName(caller.Location);
+            return InitLanguage(caller, resNamespace, resName, lang, dir);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
