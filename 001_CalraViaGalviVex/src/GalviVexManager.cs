@@ -13,6 +13,7 @@ using CalraVia.Core.Logging;
 using CalraVia.Core.Exceptions;
 
 using CalraVia.GalviVex.Gui;
+using CalraVia.GalviVex.Gui.StaticGrid;
 using CalraVia.GalviVex.Parser;
 using CalraVia.GalviVex.Events;
 using CalraVia.GalviVex.Utility;

@@ -3,11 +3,11 @@ using System.Text;
 using System.Xml;
 using CalraVia.Core.Exceptions;
 using CalraVia.GalviVex.Localization;
-using CalraVia.GalviVex.Log;
 using CalraVia.GalviVex.Managers;
 using CalraVia.GalviVex.Model;
 using CalraVia.GalviVex.Parser;
 using CalraVia.Core.Validation;
+using ProjectsValidity = CalraVia.Core.Validation.ProjectsValidity;
 
 
 namespace CalraVia.GalviVex.Events {

@@ -1,5 +1,4 @@
 using CalraVia.Core.Resources;
-using CalraVia.Core.DAL;
 using CalraVia.Core.Utils;
 
 namespace CalraVia.GalviVex.Localization

@@ -2,14 +2,11 @@ using System;
 using System.IO;
 
 using CalraVia.Core;
-using CalraVia.GUI.Template.v2.BTExplorer.MainWindow;
 using CalraVia.GUI.Plugins.Common.Reflection;
 using CalraVia.Core.Utils;
 using CalraVia.Core.Exceptions;
 using CalraVia.GalviVex.Utility;
 using CalraVia.GalviVex.Model;
-using CalraVia.GalviVex.Gui.Common;
-using CalraVia.SdcComponent.WizardComponent;
 using CalraVia.SdcComponent;
 using CalraVia.GalviVex.Localization;
 using CalraVia.GalviVex.Gui.StaticGrid.PropGrid;

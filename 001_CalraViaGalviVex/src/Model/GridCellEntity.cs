@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 
-using CalraVia.GUI.Plugins.Common.Utilities;
 
 
 namespace CalraVia.GalviVex.Model

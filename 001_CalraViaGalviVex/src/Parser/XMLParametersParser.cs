@@ -13,14 +13,10 @@ using CalraVia.GalviVex.Model;
 using CalraVia.GalviVex.Utility;
 using CalraVia.GalviVex.Managers;
 using CalraVia.GalviVex.Localization;
-using CalraVia.GalviVex.Script;
 using CalraVia.GUI.Plugins.Common.Reflection;
 using CalraVia.Core;
 using CalraVia.Core.Exceptions;
-using CalraVia.Core.Logger;
 using CalraVia.Core.Utils;
-using CalraVia.GUI.CommonComponents.MessageWindow;
-using CalraVia.GUI.CommonComponents.WaitDialog;
 using CalraVia.GUI.Plugins.Common;
 
 namespace CalraVia.GalviVex.Parser
@@ -313,7 +309,7 @@ namespace CalraVia.GalviVex.Parser
                 // Imposto il tipo della parametro;
                 par.Type = parNode.Attributes["type"] != null
                                         ? (ModelEntityType)GalviVexUtility.ConvertType(parNode.Attributes["type"].Value)
-                                        : ModelEntityType.Default;
+                                        : ModelEntityType.Undefined;
 
 
                 if (parNode.Attributes["dir"] != null)
@@ -1142,7 +1138,7 @@ namespace CalraVia.GalviVex.Parser
                 if (node.Attributes[strName] != null)
                 {
                     gridCellEntityModel.Type = GalviVexUtility.ConvertType(node.Attributes[strName].Value);
-                    if (gridCellEntityModel.Type == ModelEntityType.Unknown)
+                    if (gridCellEntityModel.Type == ModelEntityType.Undefined)
                     {
                         throw new BTException(
                             Localize.GetString("err.ColumnDataTypeNotManaged", node.Attributes[strName].Value));

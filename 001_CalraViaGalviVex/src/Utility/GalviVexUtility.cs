@@ -7,7 +7,7 @@ using CalraVia.GUI.Template.v2;
 using System.Reflection;
 using System.Diagnostics;
 using CalraVia.Core.Validation;
-using CalraVia.GUI.Plugins.Common.Log;
+using ProjectsValidity = CalraVia.Core.Validation.ProjectsValidity;
 using CalraVia.GUI.Plugins.Common.Reflection;
 
 

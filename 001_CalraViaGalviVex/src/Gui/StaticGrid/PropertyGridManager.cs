@@ -3,7 +3,6 @@ using CalraVia.GalviVex.Gui.StaticGrid.PropGrid;
 using CalraVia.GalviVex.Model;
 using VisualHint.SmartPropertyGrid;
 using CalraVia.GalviVex.StaticGrid;
-using CalraVia.GalviVex.Gui.Common;
 using CalraVia.GalviVex.Localization;
 using CalraVia.SdcComponent;
 using CalraVia.GUI.Plugins.Common.Reflection;
@@ -52,14 +51,14 @@ namespace CalraVia.GalviVex.Gui.StaticGrid
 		private void AssignEventHandler()
 		{
 			_pGrid.PropertyButtonIsClicked += new PropertyButtonClicked_EventHandler(_grid_PropertyButtonClicked);
-			_pGrid.PropertyChanged += new PropertyGrid.PropertyChangedEventHandler(_grid_PropertyChanged);
+			_pGrid.PropertyChanged += new VisualHint.SmartPropertyGrid.PropertyGrid.PropertyChangedEventHandler(_grid_PropertyChanged);
 			_pGrid.DisplayValuesNeeded += new DisplayValuesNeeded_EventHandler(_grid_DisplayValuesNeeded);
 		}
 
 		private void UnassignEventHandler()
 		{
 			_pGrid.PropertyButtonIsClicked -= new PropertyButtonClicked_EventHandler(_grid_PropertyButtonClicked);
-			_pGrid.PropertyChanged -= new PropertyGrid.PropertyChangedEventHandler(_grid_PropertyChanged);
+			_pGrid.PropertyChanged -= new VisualHint.SmartPropertyGrid.PropertyGrid.PropertyChangedEventHandler(_grid_PropertyChanged);
 			_pGrid.DisplayValuesNeeded -= new DisplayValuesNeeded_EventHandler(_grid_DisplayValuesNeeded);
 		}
 

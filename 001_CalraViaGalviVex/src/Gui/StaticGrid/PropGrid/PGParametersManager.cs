@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
-using CalraVia.GalviVex.Exceptions;
 using CalraVia.GalviVex.Localization;
 using CalraVia.GalviVex.Model;
 using CalraVia.GalviVex.StaticGrid.Converter;
