@@ -7,10 +7,6 @@ namespace Nit.Pelsario.Comm.SessionManager
 {
     public class SessionHelper
     {
-        public SessionHelper()
-        {
-        }
-
         /// <summary>
         /// Copies the sessions, each Output frame longer than <paramref name="bufferSize"/> bytes split into
         /// blocks (Core.GetBlockMessages), each block acknowledged by the device.

@@ -48,10 +48,6 @@ namespace Nit.Pelsario.Comm.Serial
         private Timer _answerTimer;
         private int _timeout = 3000;
 
-        public SerialIO()
-        {
-        }
-
         /// <summary>
         /// Opens the port. <paramref name="configXML"/> may set <c>baudRate</c> and <c>timeout</c> (ms, answer and write)
         /// as attributes of its root element, e.g. <c>&lt;serial baudRate="115200" timeout="3000"/&gt;</c>.

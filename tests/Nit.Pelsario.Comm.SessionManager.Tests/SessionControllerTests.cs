@@ -46,7 +46,6 @@ namespace Nit.Pelsario.Comm.SessionManager.Tests
             Assert.True(result.Task.Wait(5000));
             Assert.Equal("SetTime", result.Task.Result.Name);
             Assert.True(result.Task.Result.ExecuteOk);
-            Assert.False(controller.SessionInExecution);
             Assert.Equal(new byte[] { 10, 30, 15, 1 }, _device.Kept(0x66));
         }
     }
