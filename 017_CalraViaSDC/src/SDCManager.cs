@@ -149,7 +149,7 @@ namespace CalraVia.SDC
 			}
 			catch (Exception ex)
 			{
-				System.Windows.MessageBox.Show(ex.Message, _applicationName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning);
+				ShowWarning(ex.Message);
 				_myLogger.Log(ex.Message);
 				_stepManager.SetStepNotValid(ctrl.StepId);
 				return;
@@ -162,6 +162,13 @@ namespace CalraVia.SDC
 			if (_currentComponent is ILocalizable && LocalizationStrings != null)
 				((_currentComponent as ILocalizable)).SetLocalizationString(LocalizationStrings);
 			_currentComponent.Init();
+		}
+
+		// The WPF message box in a method of its own: it is compiled only when shown (WPF is not there under Mono)
+		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
+		private void ShowWarning(string message)
+		{
+			System.Windows.MessageBox.Show(message, _applicationName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning);
 		}
 
 		public void SetLocalizationStrings(List<string> locStrings)

@@ -14,6 +14,7 @@ namespace CalraVia.BTTree.Parser
         internal static BTTreeNodeCollection ParseConfXml(XmlDocument configurationXml, string callerId, string imageRoot, string nodeClass, bool localize)
         {
             BTTreeNodeCollection collection = new BTTreeNodeCollection();
+            collection.HtNodes = new InsertionOrderHashtable();
             foreach (XmlNode node in configurationXml.SelectNodes(BTTREE_XML_NODES))
             {
                 BTTreeTreeNode root = new BTTreeTreeNode(node, true, imageRoot, nodeClass, collection.HtNodes, localize);
