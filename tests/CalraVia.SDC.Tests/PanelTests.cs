@@ -19,5 +19,29 @@ namespace CalraVia.SDC.Tests
                 Assert.Equal("7", props["Volume"]);
             }
         }
+
+        [Fact]
+        public void EditingAParameterWritesTheProjectAndRaisesProjectModified()
+        {
+            using (Panel panel = new Panel())
+            {
+                panel.Type("Volume", "9");
+                Assert.Equal("9", panel.Project.SelectSingleNode("configurator/setup/device/volume").InnerText);
+                Assert.Single(panel.Modified);
+                Assert.Same(panel.Project, panel.Modified[0]);
+            }
+        }
+
+        [Fact]
+        public void AnOutOfRangeValueIsRefused()
+        {
+            using (Panel panel = new Panel())
+            {
+                panel.Type("Volume", "42");
+                Assert.Equal("7", panel.Project.SelectSingleNode("configurator/setup/device/volume").InnerText);
+                Assert.Equal("7", panel.Properties()["Volume"]);
+                Assert.Empty(panel.Modified);
+            }
+        }
     }
 }
