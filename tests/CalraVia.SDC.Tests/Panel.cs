@@ -133,6 +133,32 @@ namespace CalraVia.SDC.Tests
             Pump();
         }
 
+        internal Button Button(string name)
+        {
+            return Find<Button>().First(b => b.Name == name);
+        }
+
+        /// <summary>Answers Yes to the next message box (the program asks before removing items)</summary>
+        internal void AnswerYesToTheNextQuestion()
+        {
+            Timer timer = new Timer();
+            timer.Interval = 200;
+            timer.Tick += (s, e) =>
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
+                {
+                    if (f == Form)
+                    {
+                        continue;
+                    }
+                    timer.Stop();
+                    f.DialogResult = DialogResult.Yes;
+                    f.Close();
+                }
+            };
+            timer.Start();
+        }
+
         /// <summary>Clicks a tree node as the user does</summary>
         internal void Click(TreeNode node)
         {

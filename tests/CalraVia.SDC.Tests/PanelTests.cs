@@ -43,5 +43,27 @@ namespace CalraVia.SDC.Tests
                 Assert.Empty(panel.Modified);
             }
         }
+
+        [Fact]
+        public void AddingAndRemovingAnItemChangesTheProjectAndTheCounter()
+        {
+            using (Panel panel = new Panel())
+            {
+                panel.Click(panel.Node("Users"));
+                panel.Button("btnAddItem").PerformClick();
+                Panel.Pump();
+                Assert.Equal(3, panel.Project.SelectNodes("configurator/users/item").Count);
+                Assert.Equal("Users (3)", panel.Node("Users").Text);
+
+                DataGridView rows = panel.Find<DataGridView>().First();
+                rows.ClearSelection();
+                rows.Rows[0].Selected = true;
+                panel.AnswerYesToTheNextQuestion();
+                panel.Button("btnRemove").PerformClick();
+                Panel.Pump();
+                Assert.Equal(new[] { "bob", "user" }, panel.Project.SelectNodes("configurator/users/item/name").Cast<System.Xml.XmlNode>().Select(n => n.InnerText).ToArray());
+                Assert.Equal("Users (2)", panel.Node("Users").Text);
+            }
+        }
     }
 }
