@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Xml;
-using AFDIM;
 using CalraVia.Converters.XmlToXml;
 using CalraVia.Core;
 using CalraVia.Core.Exceptions;
@@ -41,6 +40,42 @@ namespace CalraVia.GUIDirector.Protocol.ProtocolManagers
         public void Dispose()
         {
             //no specific disposition needed
+        }
+
+        public void RecreateProtocolInstance()
+        {
+            //the operations run through ProtocolHelperMultiConfigurator's protocol manager: nothing to recreate
+        }
+
+        public void StartMonitoring()
+        {
+            throw new BTException(Localize.GetString("err.NotImplementedOperationForProtocol", "Start Monitoring", "BTEsu"));
+        }
+
+        public void StopMonitoring()
+        {
+            throw new BTException(Localize.GetString("err.NotImplementedOperationForProtocol", "Stop Monitoring", "BTEsu"));
+        }
+
+        public object GetDataForControl(object obj)
+        {
+            //no values are read from the device while the project is edited
+            return null;
+        }
+
+        public string PrintToFile()
+        {
+            throw new BTException(Localize.GetString("err.NotImplementedOperationForProtocol", "Print To File", "BTEsu"));
+        }
+
+        public void CloseSession()
+        {
+            //no session stays open between operations
+        }
+
+        public void ActivateLogging(bool active)
+        {
+            GlobalProperties.BtESUlog = active ? LogManager.GetLogLevel() : 0;
         }
 
         private ParametersUpdatedhandler _parametersUpdated;

@@ -10,7 +10,7 @@ using CalraVia.Core.ParametersManagement;
 using CalraVia.Core.Utils;
 using CalraVia.GUIDirector.Localization;
 using CalraVia.GUIDirector.Managers;
-using CalraVia.GUIDirector.Utilities.GenericUtilities;
+using static CalraVia.GUIDirector.Utilities.GenericUtilities;
 using CalraVia.GUIDirector.Protocol.ProtocolInfos;
 using CalraVia.GUIMasterCommon;
 using CalraVia.Protocol.ProtocolManager;

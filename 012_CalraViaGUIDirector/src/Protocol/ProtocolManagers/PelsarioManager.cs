@@ -11,7 +11,7 @@ using CalraVia.Core.Utils;
 using CalraVia.GUIDirector.Localization;
 using CalraVia.GUIDirector.Managers;
 using CalraVia.GUIDirector.Protocol.ProtocolInfos;
-using CalraVia.GUIDirector.Utilities.GenericUtilities;
+using static CalraVia.GUIDirector.Utilities.GenericUtilities;
 using CalraVia.GUIMasterCommon;
 using CalraVia.Protocol.ProtocolManager;
 using CalraVia.Protocol.ProtocolManager.Model;
@@ -44,6 +44,7 @@ namespace CalraVia.GUIDirector.Protocol.ProtocolManagers
         {
             TimeZone = timeZone;
             DeviceAttributes = deviceAttributes;  
+            RecreateProtocolInstance();
         }
 
         public virtual void CreateMultiDeviceInfo()
@@ -72,6 +73,42 @@ namespace CalraVia.GUIDirector.Protocol.ProtocolManagers
         public void Dispose()
         {
             //no specific disposition needed
+        }
+
+        public void RecreateProtocolInstance()
+        {
+            _protocolManager = new CalraVia.Protocol.ProtocolManager.ProtocolManager();
+        }
+
+        public void StartMonitoring()
+        {
+            throw new BTException(Localize.GetString("err.NotImplementedOperationForProtocol", "Start Monitoring", "Pelsario"));
+        }
+
+        public void StopMonitoring()
+        {
+            throw new BTException(Localize.GetString("err.NotImplementedOperationForProtocol", "Stop Monitoring", "Pelsario"));
+        }
+
+        public object GetDataForControl(object obj)
+        {
+            //no values are read from the device while the project is edited
+            return null;
+        }
+
+        public string PrintToFile()
+        {
+            throw new BTException(Localize.GetString("err.NotImplementedOperationForProtocol", "Print To File", "Pelsario"));
+        }
+
+        public void CloseSession()
+        {
+            //no session stays open between operations
+        }
+
+        public void ActivateLogging(bool active)
+        {
+            GlobalProperties.BtESUlog = active ? LogManager.GetLogLevel() : 0;
         }
 
         public void DownloadConfiguration(CalraVia.Protocol.ProtocolManager.ProtocolManager protocolManager, XmlDocument project, Form parent, out bool operationCorrectlyCompleted, List<BTFileInfo> fileListRx, object extraRules, string tmpFolder, string confDir)
