@@ -11,7 +11,7 @@ namespace CalraVia.Protocol.ProtocolManager
     /// Runs the operations of a MultiDeviceInfo (upload, download, firmware update, device
     /// information) on each of its devices, behind a progress dialog.
     /// </summary>
-    public class ProtocolManager
+    public partial class ProtocolManager
     {
         private ProgressDialog _dialog;
 

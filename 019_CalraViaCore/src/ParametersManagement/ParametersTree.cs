@@ -4,8 +4,7 @@ namespace CalraVia.Core.ParametersManagement
 {
     /// <summary>
     /// The parameters of a device as a protocol reads them, handed to the subscribers of a
-    /// protocol manager's ParametersUpdated. Its members come with the Modbus monitoring path,
-    /// which nothing in the build runs yet.
+    /// protocol manager's ParametersUpdated (the Modbus monitoring path).
     /// </summary>
     public class ParametersTree
     {
