@@ -312,6 +312,14 @@ namespace CalraVia.GUIDirector.DataFlow
             return _projectXmlManager.GetProjectXml();
         }
 
+        /// <summary>
+        /// The project XML as the panel, an import or an upload has changed it.
+        /// </summary>
+        internal void SetProjectXmlFromPanel(XmlDocument projectXml)
+        {
+            _projectXmlManager.SetProjectXml(projectXml);
+        }
+
         internal bool GetProjectName(out string projectName)
         {
             return _projectXmlManager.GetProjectName(out projectName);
