@@ -84,6 +84,7 @@ namespace CalraVia.Protocol.ProtocolManager
         private void RunOperation(ManagedProtocolProvider protocol, SingleDeviceInfo device, ProtocolOperationInfo operation, string tmpFolder, short logLevel)
         {
             BTESUSingleDeviceInfo btesu = device as BTESUSingleDeviceInfo;
+            PELSARIOSingleDeviceInfo pelsario = device as PELSARIOSingleDeviceInfo;
             switch (operation.OperationType)
             {
                 case OperationType.START_FW_UPDATE:
@@ -98,6 +99,15 @@ namespace CalraVia.Protocol.ProtocolManager
                     return;
                 case OperationType.START_GET_DEVICE_INFO when btesu != null:
                     device.DeviceInformations = BTESUOperations.GetDeviceInfo(btesu, operation);
+                    return;
+                case OperationType.START_UPLOAD when pelsario != null:
+                    PelsarioOperations.Upload(this, pelsario, operation, tmpFolder);
+                    return;
+                case OperationType.START_DOWNLOAD when pelsario != null:
+                    PelsarioOperations.Download(this, operation);
+                    return;
+                case OperationType.START_GET_DEVICE_INFO when pelsario != null:
+                    device.DeviceInformations = PelsarioOperations.GetDeviceInfo(this, operation);
                     return;
                 default:
                     throw new NotSupportedException(operation.OperationType + " is not available for " + protocol + " devices in this build");

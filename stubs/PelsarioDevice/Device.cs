@@ -41,6 +41,15 @@ namespace PelsarioDevice
             }
         }
 
+        /// <summary>Keeps <paramref name="info"/> under <paramref name="fc"/> as an Execute frame would: what the device holds from the start.</summary>
+        public void Keep(byte[] fc, byte[] pd, byte[] info)
+        {
+            lock (_kept)
+            {
+                _kept[BitConverter.ToString(fc)] = new SerialIO.MessageDataStruct { fieldFT = EXECUTE, fieldFC = fc, fieldPD = pd, fieldINFO = info };
+            }
+        }
+
         private void Answer(SerialIO.MessageDataStruct frame)
         {
             lock (_kept)

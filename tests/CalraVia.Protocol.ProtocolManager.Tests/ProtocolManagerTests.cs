@@ -9,6 +9,7 @@ using CalraVia.Core.FileManagement;
 using CalraVia.Core.Utils;
 using CalraVia.Protocol.ProtocolManager.Model;
 using PIDevice;
+using PelsarioDevice;
 using TestSupport;
 using Xunit;
 
@@ -61,13 +62,13 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
             return device;
         }
 
-        private bool Launch(SingleDeviceInfo device, ProtocolOperationInfo operation)
+        private bool Launch(SingleDeviceInfo device, ProtocolOperationInfo operation, int comPort = 41)
         {
             device.AddOperation(operation);
             var mdev = new MultiDeviceInfo { ManagedProtocolProvider = device is BTESUSingleDeviceInfo ? ManagedProtocolProvider.BTESU : ManagedProtocolProvider.PELSARIO };
             mdev.AddDevice(device);
             var manager = new ProtocolManager();
-            manager.CurrentProtocolProvider.ComPortNum = 41;
+            manager.CurrentProtocolProvider.ComPortNum = comPort;
             bool result;
             manager.LaunchGUI(null, null, "CalraVia_Configurator", "en", "CalraVia", _tmp, mdev, UPNPSelectionMode.NOT_VISIBLE,
                 _tmp, 0, "UTC", 0, false, true, out result);
@@ -129,6 +130,80 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
 
             Assert.Contains("refused the login of upl", operation.ErrorMessage);
             Assert.Empty(operation.FileListRx);
+        }
+
+        /// <summary>A session document: the time (10:30:00, zone 1), acknowledged.</summary>
+        private const string TimeSession = @"<download><session name=""Clock""><frame direction=""OUT"">1</frame><answer direction=""IN"">9</answer></session>
+  <frames><frame name=""ExecuteTime""><id>1</id><ft>7D</ft><fc>66</fc><pd val=""04"">0A1E0001</pd></frame></frames>
+  <answers><answer name=""ExecuteAck""><id>9</id><ft>7D</ft><fc>01</fc><pd val=""00""/></answer></answers></download>";
+
+        /// <summary>Runs the operation on a PELSARIO device, as 012's PelsarioManager describes it, with the device stand-in on serial port COM42.</summary>
+        private bool LaunchOnSerialDevice(ProtocolOperationInfo operation, Action<Device> prepare, out Device device, out PELSARIOSingleDeviceInfo pelsario)
+        {
+            using (var line = new PtyPair("COM42"))
+            {
+                device = new Device(line.PeerPath);
+                prepare(device);
+                string port = Path.Combine(Here, "COM42");
+                File.Delete(port);
+                Process.Start("ln", $"-s {line.PortPath} {port}").WaitForExit();
+                Environment.CurrentDirectory = Here;
+                pelsario = new PELSARIOSingleDeviceInfo { ObjectModelUSBSerial = "0110", DfuVid = "0483", DfuPid = "DF11", ServicePackPassword = "sp-pwd", ConfPwd = "conf-pwd" };
+                pelsario.SetDeviceCodes(null, "0110", "panel");
+                try
+                {
+                    return Launch(pelsario, operation, 42);
+                }
+                finally
+                {
+                    device.Dispose();
+                    File.Delete(port);
+                }
+            }
+        }
+
+        [Fact]
+        public void PelsarioUpload_GivesTheDeviceConfigurationBackInFileListRx()
+        {
+            string template = Path.Combine(_work, "clock.xml");
+            File.WriteAllText(template, TimeSession);
+            var operation = new ProtocolOperationInfo(OperationType.START_UPLOAD, new List<BTFileInfo> { new BTFileInfo(template, null) }, 5000) { CodeBaseForUploadedFiles = _tmp };
+            Device device;
+            PELSARIOSingleDeviceInfo pelsario;
+
+            Assert.True(LaunchOnSerialDevice(operation, d => d.Keep(new byte[] { 0x66 }, new byte[] { 0x04 }, new byte[] { 7, 45, 0, 2 }), out device, out pelsario), operation.ErrorMessage);
+
+            BTFileInfo received = Assert.Single(operation.FileListRx);
+            Assert.Equal(Path.Combine(_tmp, "clock.xml"), received.FullPath);
+            var doc = new System.Xml.XmlDocument();
+            doc.Load(received.FullPath);
+            Assert.Equal("072D0002", doc.SelectSingleNode("//frames/frame[@name='ExecuteTime']/pd").InnerText);
+        }
+
+        [Fact]
+        public void PelsarioDownload_PutsTheSessionsHandedInOnTheDevice()
+        {
+            string session = Path.Combine(_work, "clock.xml");
+            File.WriteAllText(session, TimeSession);
+            var operation = new ProtocolOperationInfo(OperationType.START_DOWNLOAD) { FileListTx = new List<BTFileInfo> { new BTFileInfo(session, null) } };
+            Device device;
+            PELSARIOSingleDeviceInfo pelsario;
+
+            Assert.True(LaunchOnSerialDevice(operation, d => { }, out device, out pelsario), operation.ErrorMessage);
+
+            Assert.Equal(new byte[] { 0x0A, 0x1E, 0x00, 0x01 }, device.Kept(0x66));
+        }
+
+        [Fact]
+        public void PelsarioDeviceInfo_ComesBackToTheCaller()
+        {
+            var operation = new ProtocolOperationInfo(OperationType.START_GET_DEVICE_INFO);
+            Device device;
+            PELSARIOSingleDeviceInfo pelsario;
+
+            Assert.True(LaunchOnSerialDevice(operation, d => d.Keep(new byte[] { 0x81 }, new byte[] { 0x03 }, new byte[] { 3, 2, 17 }), out device, out pelsario), operation.ErrorMessage);
+
+            Assert.Equal("3.2.17", pelsario.DeviceInformations.FirmwareVersion);
         }
 
         private static string HexRecord(int address, int type, byte[] data)
