@@ -12,7 +12,7 @@ namespace calravia.GUIMaster.GUIControls {
                 RaiseTestStarted(testName);
                 Thread.Sleep(duration);
                 int val = (new System.Random().Next(0, 10));
-                TestResult result = (val > 5) ? TestResult.Failed : TestResult.Endended;
+                TestResult result = (val > 5) ? TestResult.Ko : TestResult.Ok;
                 RaiseTestEnded(result, testName);
             }));
             processThread.Start();

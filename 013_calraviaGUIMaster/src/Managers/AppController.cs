@@ -6,7 +6,6 @@ using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using calravia.GUIMaster.Utilities;
-using CalraVia.Core.Log;
 using CalraVia.Core.ParametersManagement;
 using CalraVia.GUIMasterCommon;
 using calravia.GUIMaster.Managers.ModBasServerMenu;
@@ -14,7 +13,6 @@ using System.Threading;
 
 using CalraVia.Core.Resources;
 using CalraVia.Protocol.ProtocolManager;
-using calravia.GUIMaster.Forms.Tests;
 using CalraVia.Protocol.ProtocolManager.Model.Tests;
 using CalraVia.Core.Exceptions;
 using CalraVia.GUIMaster.Managers.LanguagesMenu;
@@ -354,6 +352,10 @@ namespace calravia.GUIMaster.Managers
 
         public void AddDevice()
         {
+            if (AddDeviceRequested != null)
+            {
+                AddDeviceRequested(this, null);
+            }
         }
 
         public void RemoveDevices()
