@@ -1,7 +1,6 @@
 using CalraVia.Protocol.ProtocolManager.Model;
 using System.Windows;
 using CalraVia.Pelsario.ServerMD;
-using CalraVia.Protocol.ProtocolManager.Exceptions;
 using CalraVia.GUIDirector.Managers;
 
 namespace CalraVia.GUIDirector.Protocol.ProtocolManagers
