@@ -216,23 +216,23 @@ namespace VisualHint.SmartPropertyGrid
 
         public PropertyEnumerator AppendRootCategory(int id, string name)
         {
-            Property p = Register(new Property(this, id, name, null, null, null, null));
+            Property p = new Property(this, id, name, null, null, null, null);
             _roots.Add(p);
-            return p.Enumerator;
+            return Register(p).Enumerator;
         }
 
         public PropertyEnumerator AppendSubCategory(PropertyEnumerator parent, int id, string name)
         {
-            Property p = Register(new Property(this, id, name, null, null, null, parent.Property));
+            Property p = new Property(this, id, name, null, null, null, parent.Property);
             parent.Property.Children.Add(p);
-            return p.Enumerator;
+            return Register(p).Enumerator;
         }
 
         public PropertyEnumerator AppendProperty(PropertyEnumerator parent, int id, string name, object target, string propertyName, string comment)
         {
-            Property p = Register(new Property(this, id, name, target, propertyName, comment, parent.Property));
+            Property p = new Property(this, id, name, target, propertyName, comment, parent.Property);
             parent.Property.Children.Add(p);
-            return p.Enumerator;
+            return Register(p).Enumerator;
         }
 
         private Property Register(Property p)
@@ -316,15 +316,25 @@ namespace VisualHint.SmartPropertyGrid
         }
 
         private bool _updating;
+        private bool _refreshPending;
 
+        /// <summary>Shows the properties again; a call made while the grid is being filled is done afterwards</summary>
         internal void RefreshView()
         {
             if (_updating)
+            {
+                _refreshPending = true;
                 return;
+            }
             _updating = true;
             try
             {
-                View.SelectedObject = _roots.Count == 0 ? null : new GridObject(this, _roots);
+                do
+                {
+                    _refreshPending = false;
+                    View.SelectedObject = _roots.Count == 0 ? null : new GridObject(this, _roots);
+                }
+                while (_refreshPending);
             }
             finally
             {
@@ -408,10 +418,10 @@ namespace VisualHint.SmartPropertyGrid
             public EventDescriptorCollection GetEvents(Attribute[] attributes) { return EventDescriptorCollection.Empty; }
             public PropertyDescriptorCollection GetProperties() { return _props; }
             public PropertyDescriptorCollection GetProperties(Attribute[] attributes) { return _props; }
+            /// <summary>This object owns every property (the descriptors know their targets; converters get them through their context)</summary>
             public object GetPropertyOwner(PropertyDescriptor pd)
             {
-                GridPropertyDescriptor d = pd as GridPropertyDescriptor;
-                return d != null ? d.Property.Value.TargetInstance : this;
+                return this;
             }
         }
 

@@ -1,5 +1,6 @@
 using System.Linq;
 using System.Windows.Forms;
+using CalraVia.Core.Validation.ProjectsValidity;
 using Xunit;
 
 namespace CalraVia.SDC.Tests
@@ -63,6 +64,35 @@ namespace CalraVia.SDC.Tests
                 Panel.Pump();
                 Assert.Equal(new[] { "bob", "user" }, panel.Project.SelectNodes("configurator/users/item/name").Cast<System.Xml.XmlNode>().Select(n => n.InnerText).ToArray());
                 Assert.Equal("Users (2)", panel.Node("Users").Text);
+            }
+        }
+
+        [Fact]
+        public void ClickedNodesShowTheirPageAndValidationResultsColourAndSelect()
+        {
+            using (Panel panel = new Panel())
+            {
+                panel.Click(panel.Node("Network"));
+                Assert.Equal(new[] { "DHCP", "IP address" }, panel.Properties().Keys.OrderBy(k => k).ToArray());
+
+                panel.Click(panel.Node("General"));
+                ValidityItem item = new ValidityItem();
+                item.Severity = Severity.Error;
+                item.Leaf = "configurator/setup/network/ip";
+                item.ItemValidityDescription = "address in use";
+                ProjectValidity validity = new ProjectValidity(-100);
+                validity.Add(item);
+                ProjectValidityGroup group = new ProjectValidityGroup();
+                group.Add(validity);
+                panel.Sdc.ProjectValidated(group);
+                Panel.Pump();
+                Assert.Equal(System.Drawing.Color.Red, panel.Node("Network").ForeColor);
+                Assert.NotEqual(System.Drawing.Color.Red, panel.Node("General").ForeColor);
+
+                panel.Sdc.ValidityItemDoubleClick(item);
+                Panel.Pump();
+                Assert.Same(panel.Node("Network"), panel.Tree.SelectedNode);
+                Assert.Equal("IP address", panel.Grid.SelectedGridItem.Label);
             }
         }
     }
