@@ -95,5 +95,25 @@ namespace CalraVia.SDC.Tests
                 Assert.Equal("IP address", panel.Grid.SelectedGridItem.Label);
             }
         }
+
+        [Fact]
+        public void TabNavigationAndLanguageChangeRelabelThePanel()
+        {
+            using (Panel panel = new Panel())
+            {
+                TabControl tabs = panel.Find<TabControl>().First(t => t.TabCount == 2);
+                Assert.Equal(new[] { "Configuration", "Summary" }, tabs.TabPages.Cast<TabPage>().Select(t => t.Text).ToArray());
+                tabs.SelectedIndex = 1;
+                Panel.Pump();
+                Assert.Equal("Summary", panel.Find<TreeView>().Single(t => t.Visible && t.Nodes.Count > 0).Nodes[0].Text);
+
+                tabs.SelectedIndex = 0;
+                Panel.Pump();
+                panel.Sdc.ChangeLanguage("it", panel.MasterTable("it"));
+                Panel.Pump();
+                Assert.Equal(new[] { "Generale", "Rete", "Utenti (2)" }, panel.Tree.Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
+                Assert.Contains("Nome progetto", panel.Properties().Keys);
+            }
+        }
     }
 }
