@@ -488,11 +488,6 @@ namespace Janus.Windows.GridEX
             return View.CurrentRow == null ? null : new GridEXRow(this, View.CurrentRow);
         }
 
-        public GridEXRow GetRow(int position)
-        {
-            return position < 0 || position >= View.Rows.Count ? null : new GridEXRow(this, View.Rows[position]);
-        }
-
         public GridEXRow[] GetRows()
         {
             List<GridEXRow> rows = new List<GridEXRow>();

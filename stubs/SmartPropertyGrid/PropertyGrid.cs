@@ -85,7 +85,7 @@ namespace VisualHint.SmartPropertyGrid
             }
         }
 
-        public object GetValue()
+        internal object GetValue()
         {
             return Descriptor == null ? null : Descriptor.GetValue(TargetInstance);
         }
@@ -270,17 +270,6 @@ namespace VisualHint.SmartPropertyGrid
                 View.SelectedGridItem = item;
             if (focus)
                 View.Focus();
-        }
-
-        /// <summary>The property whose row is selected in the grid, or null.</summary>
-        public PropertyEnumerator SelectedProperty
-        {
-            get
-            {
-                GridItem item = View.SelectedGridItem;
-                GridPropertyDescriptor d = item == null ? null : item.PropertyDescriptor as GridPropertyDescriptor;
-                return d == null ? null : d.Property.Enumerator;
-            }
         }
 
         public void Clear()
