@@ -35,7 +35,7 @@ namespace CalraVia.GUIDirector
             GenericUtilities.InitAppAttributes();
             CreateIni();
 
-            GUIDirector director = new GUIDirector();
+            Managers.GUIDirector director = new Managers.GUIDirector();
             director.Init();
             director.Run();
         }

@@ -26,6 +26,7 @@ using CalraVia.GUIMasterCommon;
 using CalraVia.Protocol.ProtocolManager.Model;
 using CalraVia.SDC;
 using CalraVia.SdcComponent;
+using CalraVia.SdcComponent.Interfaces;
 
 namespace CalraVia.GUIDirector.Managers
 {
@@ -37,7 +38,7 @@ namespace CalraVia.GUIDirector.Managers
     {
         #region Fields
 
-        private GUIMaster _guiMaster;
+        private calravia.GUIMaster.GUIMaster _guiMaster;
         private SDCManager _sdc;
         private CalraVia.SVM.SVM _svm;
         private ValidityManager _validityManager;
@@ -113,7 +114,7 @@ namespace CalraVia.GUIDirector.Managers
                 _plantManager.DeviceDropped += plantManager_DeviceDropped;
             }
 
-            _guiMaster = (GUIMaster)new GUIMasterFactory().GetModule(GenericUtilities.ThemeParser, GenericUtilities.GetAppAttributes(), false, AppAttributes.ValidityManagerPresent, AppAttributes.ActiveMenuItems, _sdc, _validityManager, AppAttributes.VisualMode, AppAttributes.ImagePath, _upnpSearcher, _plantManager, _deviceSelector);
+            _guiMaster = (calravia.GUIMaster.GUIMaster)new GUIMasterFactory().GetModule(GenericUtilities.ThemeParser, GenericUtilities.GetAppAttributes(), false, AppAttributes.ValidityManagerPresent, AppAttributes.ActiveMenuItems, _sdc, _validityManager, AppAttributes.VisualMode, AppAttributes.ImagePath, _upnpSearcher, _plantManager, _deviceSelector);
             AssignGuiMasterEvents();
         }
 
@@ -214,7 +215,7 @@ namespace CalraVia.GUIDirector.Managers
         {
             XmlDocument project = CurrentDevice.GetProjectXml();
             if (_sdc != null)
-                _sdc.SetProjectXml(project, SetProjectXmlAction.NewProject);
+                _sdc.SetProjectXml(project, SetProjectXmlAction.New);
             _svm.Validate(project);
         }
 
@@ -406,7 +407,10 @@ namespace CalraVia.GUIDirector.Managers
         internal void guiMaster_DeviceInfoRequested(object sender, object param)
         {
             if (RunDeviceOperation(OperationType.START_GET_DEVICE_INFO, null, null) && _guiMaster != null)
-                _guiMaster.SetDeviceInformations(LastDeviceInfo.DeviceInformations);
+            {
+                DeviceInformations info = LastDeviceInfo.DeviceInformations;
+                _guiMaster.SetDeviceInformations(new DeviceInformationBase { DeviceFriendlyName = info.DeviceFriendlyName, DwnRange = info.DwnRange, UplRange = info.UplRange, UpdRange = info.UpdRange, ProtocolInt = info.ProtocolInt });
+            }
         }
 
         #endregion
