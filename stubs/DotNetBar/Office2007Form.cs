@@ -4,5 +4,7 @@ namespace DevComponents.DotNetBar
 {
     public class Office2007Form : System.Windows.Forms.Form
     {
+        /// <summary>Glass frame on Vista and later: WinForms draws no glass, the value is only kept.</summary>
+        public bool EnableGlass { get; set; }
     }
 }

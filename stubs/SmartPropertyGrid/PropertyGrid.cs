@@ -67,7 +67,19 @@ namespace VisualHint.SmartPropertyGrid
                 Descriptor = TypeDescriptor.GetProperties(target)[propertyName];
         }
 
+        /// <summary>A managed value: the grid holds it itself.</summary>
+        internal PropertyValue(Property owner, Type valueType, object value)
+        {
+            Owner = owner;
+            _valueType = valueType;
+            _managedValue = value;
+        }
+
+        private readonly Type _valueType;
+        private object _managedValue;
+
         internal PropertyDescriptor Descriptor { get; private set; }
+        internal Type ValueType { get { return Descriptor != null ? Descriptor.PropertyType : _valueType; } }
         public object TargetInstance { get; private set; }
         public ImageList ImageList { get; set; }
         public Size ImageSize { get; set; }
@@ -85,9 +97,23 @@ namespace VisualHint.SmartPropertyGrid
             }
         }
 
+        /// <summary>The value as text.</summary>
+        public string DisplayStringWithoutLook
+        {
+            get
+            {
+                object value = GetValue();
+                if (value == null)
+                    return string.Empty;
+                return ValueType == null ? value.ToString() : TypeDescriptor.GetConverter(ValueType).ConvertToString(value);
+            }
+        }
+
         internal object GetValue()
         {
-            return Descriptor == null ? null : Descriptor.GetValue(TargetInstance);
+            if (Descriptor == null)
+                return _managedValue;
+            return Descriptor.GetValue(TargetInstance);
         }
 
         /// <summary>Sets the value as it is, without validation (as a program does).</summary>
@@ -95,13 +121,15 @@ namespace VisualHint.SmartPropertyGrid
         {
             if (Descriptor != null)
                 Descriptor.SetValue(TargetInstance, ConvertToPropertyType(value));
+            else if (_valueType != null)
+                _managedValue = ConvertToPropertyType(value);
         }
 
         internal object ConvertToPropertyType(object value)
         {
-            if (value == null || Descriptor == null || Descriptor.PropertyType.IsInstanceOfType(value))
+            if (value == null || ValueType == null || ValueType.IsInstanceOfType(value))
                 return value;
-            return Convert.ChangeType(value, Descriptor.PropertyType);
+            return Convert.ChangeType(value, ValueType);
         }
     }
 
@@ -133,7 +161,9 @@ namespace VisualHint.SmartPropertyGrid
         public string DisplayName { get; set; }
         public string Comment { get; set; }
         public object Tag { get; set; }
-        public PropertyValue Value { get; private set; }
+        /// <summary>Index of the property's image (the WinForms grid shows none; kept only).</summary>
+        public int ImageIndex { get; set; }
+        public PropertyValue Value { get; internal set; }
         public PropertyFeel Feel { get; set; }
         public PropertyLook Look { get; set; }
 
@@ -235,6 +265,20 @@ namespace VisualHint.SmartPropertyGrid
             return Register(p).Enumerator;
         }
 
+        public PropertyEnumerator AppendManagedProperty(PropertyEnumerator parent, int id, string name, Type valueType, object value, string comment, params Attribute[] attributes)
+        {
+            Property p = new Property(this, id, name, null, null, comment, parent.Property);
+            p.Value = new PropertyValue(p, valueType, value);
+            foreach (Attribute attribute in attributes)
+            {
+                ReadOnlyAttribute readOnly = attribute as ReadOnlyAttribute;
+                if (readOnly != null)
+                    p.Value.ReadOnly = readOnly.IsReadOnly;
+            }
+            parent.Property.Children.Add(p);
+            return Register(p).Enumerator;
+        }
+
         private Property Register(Property p)
         {
             new PropertyEnumerator(p);
@@ -306,6 +350,19 @@ namespace VisualHint.SmartPropertyGrid
 
         private bool _updating;
         private bool _refreshPending;
+
+        /// <summary>Holds back the showing of the properties until EndUpdate</summary>
+        public void BeginUpdate()
+        {
+            _updating = true;
+        }
+
+        public void EndUpdate()
+        {
+            _updating = false;
+            if (_refreshPending)
+                RefreshView();
+        }
 
         /// <summary>Shows the properties again; a call made while the grid is being filled is done afterwards</summary>
         internal void RefreshView()
@@ -504,10 +561,10 @@ namespace VisualHint.SmartPropertyGrid
                 _inner = property.Value.Descriptor;
             }
 
-            public override Type ComponentType { get { return Property.Value.TargetInstance.GetType(); } }
+            public override Type ComponentType { get { return Property.Value.TargetInstance != null ? Property.Value.TargetInstance.GetType() : typeof(GridObject); } }
             public override bool IsReadOnly { get { return Property.Value.ReadOnly || !Property.Enabled; } }
-            public override Type PropertyType { get { return _inner != null ? _inner.PropertyType : typeof(object); } }
-            public override TypeConverter Converter { get { return new ContextConverter(this, _inner != null ? _inner.Converter : new TypeConverter()); } }
+            public override Type PropertyType { get { return Property.Value.ValueType ?? typeof(object); } }
+            public override TypeConverter Converter { get { return new ContextConverter(this, _inner != null ? _inner.Converter : TypeDescriptor.GetConverter(PropertyType)); } }
 
             public override object GetEditor(Type editorBaseType)
             {

@@ -27,6 +27,20 @@ namespace CalraVia.GUI.CommonComponents.Grids.PropertyGrids
             get { return _propList; }
         }
 
+        /// <summary>
+        /// Id of the last property numbered (the counter of NewId)
+        /// </summary>
+        public int Id
+        {
+            get { return _lastId; }
+            set { _lastId = value; }
+        }
+
+        /// <summary>
+        /// The root category of the grid
+        /// </summary>
+        public PropertyEnumerator RootEnum { get; set; }
+
         #endregion
 
         #region Public Methods
