@@ -1,20 +1,33 @@
 // Stand-in for Janus.Windows.GridEX (Janus Systems GridEX grid control), which no registry serves.
-// It shows an unbound grid in a WinForms DataGridView and offers only the members this program calls.
+// It shows an unbound grid, or a list bound through DataSource with the columns of its layout, in a WinForms
+// DataGridView and offers only the members this program calls; the style properties are kept and not drawn.
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
+using System.Xml;
 
 namespace Janus.Windows.GridEX
 {
     public enum BoundMode { Bound, Unbound }
     public enum RowType { Record, GroupHeader, NewRecord }
     public enum EditMode { EditOff, EditOn }
-    public enum EditType { NoEdit, TextBox, MultiColumnCombo, TextBoxWithEllipsisButton, CalendarCombo }
+    public enum EditType { NoEdit, TextBox, MultiColumnCombo, TextBoxWithEllipsisButton, CalendarCombo, CheckBox }
     public enum ColumnType { Text, Image, CheckBox }
     public enum ButtonStyle { NoButton, Ellipsis, ButtonCell }
     public enum CellButtonDisplayMode { Always, MouseOver }
+    public enum CellToolTip { NoToolTip, TruncatedText }
+    public enum FocusStyle { None, Solid }
+    public enum GridLineStyle { None, Solid }
+    public enum HideSelection { Highlight }
+    public enum Office2007ColorScheme { Default, Blue, Silver, Black }
+    public enum BackgroundGradientMode { NoGradient, Vertical, Office2007 }
+    public enum TriState { Empty, True, False }
+    public enum ThemedArea { None }
+    public enum UpdateMode { RowUpdate, CellUpdate }
+    public enum VisualStyle { Standard, Office2007 }
 
     public delegate void ColumnActionEventHandler(object sender, ColumnActionEventArgs e);
     public delegate void SizingColumnEventHandler(object sender, SizingColumnEventArgs e);
@@ -62,6 +75,28 @@ namespace Janus.Windows.GridEX
     {
         public Color BackColor { get; set; }
         public Color ForeColor { get; set; }
+        public Color BackColorGradient { get; set; }
+        public BackgroundGradientMode BackgroundGradientMode { get; set; }
+        public TriState FontBold { get; set; }
+    }
+
+    public class GridEXControlStyle
+    {
+        public Color ControlTextColor { get; set; }
+    }
+
+    public class GridEXVisualStyleAreas
+    {
+        public VisualStyle CheckBoxStyle { get; set; }
+    }
+
+    /// <summary>
+    /// The columns of a grid, written in LayoutString as
+    /// &lt;GridEXLayoutData&gt;&lt;AllowEdit&gt;True&lt;/AllowEdit&gt;&lt;RootTable&gt;&lt;Columns&gt;&lt;Column0&gt;&lt;Key/&gt;&lt;Caption/&gt;&lt;DataMember/&gt;&lt;ColumnType/&gt;&lt;EditType/&gt;&lt;/Column0&gt;...
+    /// </summary>
+    public class GridEXLayout
+    {
+        public string LayoutString { get; set; }
     }
 
     public class GridEXValueListItem
@@ -93,6 +128,8 @@ namespace Janus.Windows.GridEX
         public ButtonStyle ButtonStyle { get; set; }
         public CellButtonDisplayMode ButtonDisplayMode { get; set; }
         public bool HasValueList { get; set; }
+        /// <summary>Property of the bound items shown in the column.</summary>
+        public string DataMember { get; set; }
         public GridEXValueListItemCollection ValueList { get; private set; }
 
         public string Caption
@@ -146,13 +183,15 @@ namespace Janus.Windows.GridEX
 
         public GridEXColumn Add(GridEXColumn column)
         {
-            DataGridViewColumn vc = new DataGridViewTextBoxColumn();
+            DataGridViewColumn vc = column.ColumnType == ColumnType.CheckBox ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
             vc.Name = column.Key;
+            vc.DataPropertyName = column.DataMember;
             vc.HeaderText = column.Caption;
             vc.Visible = column.Visible;
             vc.SortMode = DataGridViewColumnSortMode.NotSortable;
             vc.ReadOnly = column.EditType == EditType.NoEdit;
-            vc.ValueType = typeof(object);
+            if (column.ColumnType != ColumnType.CheckBox)
+                vc.ValueType = typeof(object);
             column.ViewColumn = vc;
             column.Grid = _grid;
             _grid.View.Columns.Add(vc);
@@ -333,8 +372,8 @@ namespace Janus.Windows.GridEX
         }
     }
 
-    /// <summary>The grid: an unbound DataGridView.</summary>
-    public class GridEX : UserControl
+    /// <summary>The grid: a DataGridView, unbound or bound to DataSource.</summary>
+    public class GridEX : UserControl, ISupportInitialize
     {
         internal readonly DataGridView View;
 
@@ -363,6 +402,13 @@ namespace Janus.Windows.GridEX
             SelectedItems = new GridEXSelectedItemCollection(this);
             EditTextBox = new GridEXEditTextBox(this);
             RowFormatStyle = new GridEXFormatStyle();
+            AlternatingRowFormatStyle = new GridEXFormatStyle();
+            FocusCellFormatStyle = new GridEXFormatStyle();
+            SelectedFormatStyle = new GridEXFormatStyle();
+            SelectedInactiveFormatStyle = new GridEXFormatStyle();
+            TableHeaderFormatStyle = new GridEXFormatStyle();
+            ControlStyle = new GridEXControlStyle();
+            VisualStyleAreas = new GridEXVisualStyleAreas();
 
             View.CellBeginEdit += View_CellBeginEdit;
             View.CellValidating += View_CellValidating;
@@ -442,6 +488,76 @@ namespace Janus.Windows.GridEX
         {
             get { return _rowFormatStyle; }
             set { _rowFormatStyle = value; }
+        }
+
+        public GridEXFormatStyle AlternatingRowFormatStyle { get; private set; }
+        public GridEXFormatStyle FocusCellFormatStyle { get; private set; }
+        public GridEXFormatStyle SelectedFormatStyle { get; private set; }
+        public GridEXFormatStyle SelectedInactiveFormatStyle { get; private set; }
+        public GridEXFormatStyle TableHeaderFormatStyle { get; private set; }
+        public GridEXControlStyle ControlStyle { get; private set; }
+        public GridEXVisualStyleAreas VisualStyleAreas { get; private set; }
+        public bool AllowColumnDrag { get; set; }
+        public bool AutomaticSort { get; set; }
+        public CellToolTip CellToolTip { get; set; }
+        public bool ColumnAutoResize { get; set; }
+        public FocusStyle FocusStyle { get; set; }
+        public Color GridLineColor { get; set; }
+        public GridLineStyle GridLineStyle { get; set; }
+        public bool GroupByBoxVisible { get; set; }
+        public HideSelection HideSelection { get; set; }
+        public Office2007ColorScheme Office2007ColorScheme { get; set; }
+        public ThemedArea ThemedAreas { get; set; }
+        public Color TreeLineColor { get; set; }
+        public UpdateMode UpdateMode { get; set; }
+        public VisualStyle VisualStyle { get; set; }
+
+        /// <summary>The list shown: its items' properties fill the columns by DataMember, edits go back to them.</summary>
+        public object DataSource
+        {
+            get { return View.DataSource; }
+            set
+            {
+                View.AutoGenerateColumns = false;
+                View.DataSource = value;
+            }
+        }
+
+        private GridEXLayout _designTimeLayout;
+
+        /// <summary>The layout the grid is made with: its columns are added to the root table.</summary>
+        public GridEXLayout DesignTimeLayout
+        {
+            get { return _designTimeLayout; }
+            set
+            {
+                _designTimeLayout = value;
+                XmlDocument doc = new XmlDocument();
+                doc.LoadXml(value.LayoutString);
+                if (string.Equals(doc.DocumentElement.SelectSingleNode("AllowEdit")?.InnerText, "True", StringComparison.OrdinalIgnoreCase))
+                    EditMode = EditMode.EditOn;
+                foreach (XmlElement c in doc.DocumentElement.SelectNodes("RootTable/Columns/*"))
+                {
+                    GridEXColumn column = new GridEXColumn(c.SelectSingleNode("Key").InnerText);
+                    XmlNode n = c.SelectSingleNode("Caption");
+                    if (n != null) column.Caption = n.InnerText;
+                    n = c.SelectSingleNode("DataMember");
+                    if (n != null) column.DataMember = n.InnerText;
+                    n = c.SelectSingleNode("ColumnType");
+                    if (n != null) column.ColumnType = (ColumnType)Enum.Parse(typeof(ColumnType), n.InnerText);
+                    n = c.SelectSingleNode("EditType");
+                    if (n != null) column.EditType = (EditType)Enum.Parse(typeof(EditType), n.InnerText);
+                    RootTable.Columns.Add(column);
+                }
+            }
+        }
+
+        public void BeginInit()
+        {
+        }
+
+        public void EndInit()
+        {
         }
 
         public int RowCount { get { return View.Rows.Count; } }

@@ -252,6 +252,33 @@ namespace calravia.GUIMaster.Tests
         }
 
         [Fact]
+        public void BabelFishPickerListsTheObjectsAndGivesTheTickedOne()
+        {
+            Assert.NotNull(_guiMaster);
+            object kitchen = new object();
+            object garage = new object();
+            var objects = new List<FormObject>
+            {
+                new FormObject { Obj = kitchen, UnivocalCode = "12", UserDescription = "Kitchen", MacAddress = "00:03:50:00:00:12", LanIpAddress = "192.168.1.12" },
+                new FormObject { Obj = garage, UnivocalCode = "13", UserDescription = "Garage", MacAddress = "00:03:50:00:00:13", LanIpAddress = "192.168.1.13" }
+            };
+            using (SelectBabelFishObject form = new SelectBabelFishObject(objects))
+            {
+                form.Show();
+                Assert.Equal("Code", form.nodeGrid.RootTable.Columns["UnivocalCode"].Caption);
+                Janus.Windows.GridEX.GridEXRow[] rows = form.nodeGrid.GetRows();
+                Assert.Equal(new object[] { "12", "13" }, rows.Select(r => r.Cells["UnivocalCode"].Value));
+                Assert.Equal("Garage", rows[1].Cells["UserDescription"].Value);
+
+                rows[1].Cells["Selected"].Value = true;
+                Assert.True(objects[1].Selected);
+                ((Button)typeof(SelectBabelFishObject).GetField("uiButtonOK", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).PerformClick();
+                Assert.Equal(DialogResult.OK, form.DialogResult);
+                Assert.Same(garage, form.SelectedObject);
+            }
+        }
+
+        [Fact]
         public void StatusBarWithoutABarIsAnInternalError()
         {
             Assert.NotNull(_guiMaster);
