@@ -10,12 +10,14 @@ using System.Runtime.Serialization;
 using System.Threading;
 using System.Windows.Forms;
 using calravia.GUIMaster;
+using calravia.GUIMaster.GUIControls;
 using calravia.GUIMaster.Managers;
 using calravia.GUIMaster.Utilities;
 using CalraVia.Core.Exceptions;
 using CalraVia.GUI.Template.v2;
 using CalraVia.GUIDirector.Factories;
 using CalraVia.GUIMasterCommon;
+using CalraVia.Protocol.ProtocolManager.Model.Tests;
 using Janus.Windows.UI.StatusBar;
 using Xunit;
 
@@ -275,6 +277,37 @@ namespace calravia.GUIMaster.Tests
                 ((Button)typeof(SelectBabelFishObject).GetField("uiButtonOK", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).PerformClick();
                 Assert.Equal(DialogResult.OK, form.DialogResult);
                 Assert.Same(garage, form.SelectedObject);
+            }
+        }
+
+        private static object GetField(object target, string name)
+        {
+            return target.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(target);
+        }
+
+        [Fact]
+        public void ModbusTestDialogShowsTheParametersOfTheChosenTest()
+        {
+            Assert.NotNull(_guiMaster);
+            Test relay = new Test(1, "Relay", "Switches the relay");
+            relay.ParameterList.Add(new TestParameter("1", "Channel", ParameterType.NumericRange, "2"));
+            relay.ParameterList.Add(new TestParameter("2", "State", ParameterType.StringCollection, "On"));
+            var tests = new CalraVia.Protocol.ProtocolManager.Model.Tests.Tests { new Test(0, "Led", "Lights the led"), relay };
+            using (ModbusTestForm form = new ModbusTestForm())
+            {
+                form.Init(tests, null);
+                form.Show();
+                object control = GetField(form, "modbusTestControl1");
+                ((ListBox)GetField(control, "_testList")).SelectedIndex = 1;
+
+                PrpModbusTest grid = (PrpModbusTest)GetField(control, "_prpModbusTest");
+                Assert.Equal("Relay", grid.RootEnum.Property.DisplayName);
+                Assert.Equal(3, grid.Id);
+                Assert.Equal("Channel", grid.FindProperty(2).Property.DisplayName);
+                Assert.Equal("2", grid.FindProperty(2).Property.Value.DisplayStringWithoutLook);
+                Assert.Equal("On", grid.FindProperty(3).Property.Value.DisplayStringWithoutLook);
+                Assert.True(grid.FindProperty(3).Property.Value.ReadOnly);
+                form.UnInit();
             }
         }
 
