@@ -1,0 +1,110 @@
+using System;
+using System.IO;
+using System.Reflection;
+using CalraVia.Core.Resources;
+using CalraVia.GUIDirector.DataFlow;
+using CalraVia.GUIDirector.Factories;
+using CalraVia.GUIDirector.Localization;
+using CalraVia.GUIDirector.Utilities;
+using CalraVia.GUIMasterCommon;
+using CalraVia.SDC;
+using CalraVia.SdcComponent;
+using Xunit;
+
+namespace CalraVia.GUIDirector.Tests
+{
+    /// <summary>
+    /// The director as Main makes it. Under Mono its Init stops where it creates the validity panel (WPF); the
+    /// fixture then makes the rest of what Init makes, as CreateModules and CreateProtocolManager make it, without
+    /// the WPF validity panel and without the main window that docks it.
+    /// </summary>
+    public sealed class DirectorFixture : IDisposable
+    {
+        internal static readonly string Here = Path.GetDirectoryName(typeof(DirectorFixture).Assembly.Location);
+
+        internal Managers.GUIDirector Director { get; private set; }
+
+        /// <summary>Where Init stopped under Mono.</summary>
+        internal Exception InitError { get; private set; }
+
+        public DirectorFixture()
+        {
+            // Main: the appParams out of AppParams.dll (beside the program: here beside the tests), then the ini file
+            GenericUtilities.ExtractAppParamsXml(Path.Combine(Here, "AppParams.dll"), Path.Combine(Path.GetTempPath(), "appParams.xml"));
+            Program.CreateIni();
+
+            Director = new Managers.GUIDirector();
+            try
+            {
+                Director.Init();
+            }
+            catch (TypeLoadException ex)
+            {
+                InitError = ex;
+            }
+
+            if (InitError != null)
+            {
+                CreateModulesWithoutWpf();
+            }
+        }
+
+        private void CreateModulesWithoutWpf()
+        {
+            TxtResourceManager rm = Localize.ApplicationResourceManager;
+            string lang = AppAttributes.Language;
+            string basePath = Get<string>("_basePath");
+            DeviceAttributes device = Get<DeviceAttributes>("_deviceAttributes");
+
+            CalraVia.SVM.SVM svm = (CalraVia.SVM.SVM)new SVMFactory().GetModule(basePath, device.SvmXmlFileName, rm, lang);
+            Set("_svm", svm);
+            svm.ValidatyItemReady += (CalraVia.SVM.ValidatyItemReadyEventHandler)Handler(typeof(CalraVia.SVM.ValidatyItemReadyEventHandler), "svm_ValidatyItemReady");
+
+            SDCManager sdc = (SDCManager)new SDCFactory().GetModule(GenericUtilities.ThemeParser, AppAttributes.Brand, AppAttributes.SoftwareFriendlyName, basePath, AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), device.SdcXmlFileName ?? AppAttributes.SdcXmlFileName, rm, lang, false, LogManager.GetLogLevel(), LogManager.MyLogger);
+            sdc.InitComponents();
+            Set("_sdc", sdc);
+            sdc.ProjectModified += (ProjectModifiedEventHandler)Handler(typeof(ProjectModifiedEventHandler), "sdc_ProjectModified");
+
+            Call("CreateProtocolManager");
+
+            PlantDataFlowHelper dataFlow = Get<PlantDataFlowHelper>("_dataFlow");
+            Guid guid = Guid.NewGuid();
+            dataFlow.CreateDeviceDataFlowHelper(guid, "1");
+            dataFlow.SetCurrentGuid(guid);
+        }
+
+        internal T Get<T>(string field)
+        {
+            return (T)Field(field).GetValue(Director);
+        }
+
+        internal void Set(string field, object value)
+        {
+            Field(field).SetValue(Director, value);
+        }
+
+        internal object Call(string method, params object[] args)
+        {
+            return typeof(Managers.GUIDirector).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Director, args);
+        }
+
+        private Delegate Handler(Type type, string method)
+        {
+            return Delegate.CreateDelegate(type, Director, typeof(Managers.GUIDirector).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance));
+        }
+
+        private static FieldInfo Field(string name)
+        {
+            return typeof(Managers.GUIDirector).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance);
+        }
+
+        public void Dispose()
+        {
+        }
+    }
+
+    [CollectionDefinition("Director")]
+    public class DirectorCollection : ICollectionFixture<DirectorFixture>
+    {
+    }
+}
