@@ -1,6 +1,9 @@
 using System;
 using System.IO;
 using System.Reflection;
+using System.Runtime.ExceptionServices;
+using System.Threading;
+using System.Windows.Forms;
 using CalraVia.Core.Resources;
 using CalraVia.GUIDirector.DataFlow;
 using CalraVia.GUIDirector.Factories;
@@ -14,13 +17,18 @@ using Xunit;
 namespace CalraVia.GUIDirector.Tests
 {
     /// <summary>
-    /// The director as Main makes it. Under Mono its Init stops where it creates the validity panel (WPF); the
-    /// fixture then makes the rest of what Init makes, as CreateModules and CreateProtocolManager make it, without
-    /// the WPF validity panel and without the main window that docks it.
+    /// The director as Main makes it, on a thread of its own that runs the message loop (the program's main thread).
+    /// Under Mono its Init stops where it creates the validity panel (WPF); the fixture then makes the rest of what
+    /// Init makes, as CreateModules and CreateProtocolManager make it, without the WPF validity panel and without
+    /// the main window that docks it: the SDC panel goes into a WinForms form of its own.
     /// </summary>
     public sealed class DirectorFixture : IDisposable
     {
         internal static readonly string Here = Path.GetDirectoryName(typeof(DirectorFixture).Assembly.Location);
+
+        private readonly Thread _ui;
+
+        internal readonly Form Form = new Form();
 
         internal Managers.GUIDirector Director { get; private set; }
 
@@ -28,6 +36,32 @@ namespace CalraVia.GUIDirector.Tests
         internal Exception InitError { get; private set; }
 
         public DirectorFixture()
+        {
+            Exception error = null;
+            ManualResetEvent ready = new ManualResetEvent(false);
+            _ui = new Thread(() =>
+            {
+                try
+                {
+                    Start();
+                }
+                catch (Exception ex)
+                {
+                    error = ex;
+                }
+                ready.Set();
+                if (error == null)
+                    Application.Run(Form);
+            });
+            _ui.SetApartmentState(ApartmentState.STA);
+            _ui.IsBackground = true;
+            _ui.Start();
+            ready.WaitOne();
+            if (error != null)
+                ExceptionDispatchInfo.Capture(error).Throw();
+        }
+
+        private void Start()
         {
             // Main: the appParams out of AppParams.dll (beside the program: here beside the tests), then the ini file
             GenericUtilities.ExtractAppParamsXml(Path.Combine(Here, "AppParams.dll"), Path.Combine(Path.GetTempPath(), "appParams.xml"));
@@ -44,9 +78,7 @@ namespace CalraVia.GUIDirector.Tests
             }
 
             if (InitError != null)
-            {
                 CreateModulesWithoutWpf();
-            }
         }
 
         private void CreateModulesWithoutWpf()
@@ -71,6 +103,40 @@ namespace CalraVia.GUIDirector.Tests
             Guid guid = Guid.NewGuid();
             dataFlow.CreateDeviceDataFlowHelper(guid, "1");
             dataFlow.SetCurrentGuid(guid);
+
+            // Run: the panel where the main window would dock it, the new project, the first step's tab as the
+            // panel's tab navigation shows it
+            Form.Size = new System.Drawing.Size(900, 600);
+            Form.Controls.Add(sdc.Sdc);
+            Form.Show();
+            Director.guiMaster_NewProjectRequested(this, null);
+            sdc.GoToStep(0);
+        }
+
+        /// <summary>Runs on the director's thread; what it throws is thrown here.</summary>
+        internal void Ui(Action action)
+        {
+            Exception error = null;
+            Form.Invoke((MethodInvoker)(() =>
+            {
+                try
+                {
+                    action();
+                }
+                catch (Exception ex)
+                {
+                    error = ex;
+                }
+            }));
+            if (error != null)
+                ExceptionDispatchInfo.Capture(error).Throw();
+        }
+
+        internal T Ui<T>(Func<T> func)
+        {
+            T result = default(T);
+            Ui(() => { result = func(); });
+            return result;
         }
 
         internal T Get<T>(string field)
@@ -85,7 +151,15 @@ namespace CalraVia.GUIDirector.Tests
 
         internal object Call(string method, params object[] args)
         {
-            return typeof(Managers.GUIDirector).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Director, args);
+            try
+            {
+                return typeof(Managers.GUIDirector).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Director, args);
+            }
+            catch (TargetInvocationException ex)
+            {
+                ExceptionDispatchInfo.Capture(ex.InnerException).Throw();
+                throw;
+            }
         }
 
         private Delegate Handler(Type type, string method)
@@ -100,6 +174,9 @@ namespace CalraVia.GUIDirector.Tests
 
         public void Dispose()
         {
+            if (Form.IsHandleCreated)
+                Form.BeginInvoke((MethodInvoker)Form.Close);
+            _ui.Join(5000);
         }
     }
 

@@ -50,7 +50,7 @@ namespace CalraVia.GUIDirector.Tests
         [Fact]
         public void NewProject_OpensTheDefaultProjectNotSaved()
         {
-            _fixture.Director.guiMaster_NewProjectRequested(this, null);
+            _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
 
             Assert.Equal("MH200N project", ProjectName(Device.GetProjectXml()));
             Assert.Equal("Kitchen light", Device.GetProjectXml().SelectSingleNode("configuratore/dynamic_leaves/actuators/item/description").InnerText);
@@ -61,21 +61,24 @@ namespace CalraVia.GUIDirector.Tests
         public void SaveAndOpenProject_WritesTheFileAndReadsItBack()
         {
             string file = Path.Combine(_work, "first.prj");
-            _fixture.Director.guiMaster_NewProjectRequested(this, null);
-            Device.SetProjectName("First");
-            // a project never saved asks for its file (SaveFileDialog); the name it gives:
-            Device.SetFileName(file);
-            Device.SetSavedProjectStatus();
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_NewProjectRequested(this, null);
+                Device.SetProjectName("First");
+                // a project never saved asks for its file (SaveFileDialog); the name it gives:
+                Device.SetFileName(file);
+                Device.SetSavedProjectStatus();
 
-            _fixture.Director.guiMaster_SaveProjectRequested(this, false);
+                _fixture.Director.guiMaster_SaveProjectRequested(this, false);
+            });
 
             Assert.True(File.Exists(file));
             Assert.True(Device.IsSaved());
 
-            _fixture.Director.guiMaster_NewProjectRequested(this, null);
+            _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
             Assert.NotEqual("First", ProjectName(Device.GetProjectXml()));
 
-            _fixture.Director.guiMaster_OpenProjectRequested(this, file);
+            _fixture.Ui(() => _fixture.Director.guiMaster_OpenProjectRequested(this, file));
 
             Assert.Equal("First", ProjectName(Device.GetProjectXml()));
             Assert.True(Device.IsSaved());

@@ -275,11 +275,21 @@ namespace CalraVia.GUIDirector.Managers
 
         private void svm_ValidatyItemReady(ProjectValidity projectValidity)
         {
+            // the SVM validates on a thread of its own: the results go to the panels on the thread that made them
+            Control ui = (Control)Owner ?? (_sdc != null ? _sdc.Sdc : null);
+            if (ui != null && ui.InvokeRequired)
+            {
+                ui.BeginInvoke(new CalraVia.SVM.ValidatyItemReadyEventHandler(svm_ValidatyItemReady), projectValidity);
+                return;
+            }
+
             ProjectValidityGroup group = new ProjectValidityGroup { projectValidity };
             if (_validityManager != null)
                 _validityManager.ProjectValidated(group);
             if (_sdc != null)
                 _sdc.ProjectValidated(group);
+            if (_guiMaster != null)
+                _guiMaster.SetProjectValidity(!projectValidity.GetErrors().Any() && !projectValidity.GetBlocking().Any());
         }
 
         private void validityManager_VMValidityItemDoubleClick(ValidityItem item)

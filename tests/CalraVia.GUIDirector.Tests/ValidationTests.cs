@@ -1,0 +1,86 @@
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using System.Xml;
+using CalraVia.Core.Validation.ProjectsValidity;
+using CalraVia.SDC;
+using Xunit;
+
+namespace CalraVia.GUIDirector.Tests
+{
+    /// <summary>
+    /// A change in the panel (SDC ProjectModified) through the director: the project is kept, marked modified,
+    /// validated by the SVM, and the results colour the panel's tree.
+    /// </summary>
+    [Collection("Director")]
+    public class ValidationTests
+    {
+        private readonly DirectorFixture _fixture;
+
+        public ValidationTests(DirectorFixture fixture)
+        {
+            _fixture = fixture;
+        }
+
+        private static TreeNode Node(Control root, string text)
+        {
+            foreach (Control c in root.Controls)
+            {
+                TreeView tree = c as TreeView;
+                if (tree != null && (tree.Visible || tree.Nodes.Count > 1))
+                {
+                    TreeNode node = tree.Nodes.Cast<TreeNode>().FirstOrDefault(n => n.Text.StartsWith(text));
+                    if (node != null)
+                        return node;
+                }
+                TreeNode found = Node(c, text);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        [Fact]
+        public void ProjectModified_ValidatesAndTheResultsReachThePanel()
+        {
+            _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
+            SDCManager sdc = _fixture.Get<SDCManager>("_sdc");
+            CalraVia.SVM.SVM svm = _fixture.Get<CalraVia.SVM.SVM>("_svm");
+            ProjectValidity result = null;
+            ManualResetEvent done = new ManualResetEvent(false);
+            CalraVia.SVM.ValidatyItemReadyEventHandler handler = v =>
+            {
+                // the new project's own validation may come first
+                if (v.GetErrors().Any())
+                {
+                    result = v;
+                    done.Set();
+                }
+            };
+            svm.ValidatyItemReady += handler;
+            try
+            {
+                // the panel's change: a fixed address without its IP address
+                XmlDocument project = (XmlDocument)_fixture.Director.CurrentDevice.GetProjectXml().Clone();
+                XmlNode address = project.SelectSingleNode("configuratore/setup/ethernet/lan/addressip");
+                address.ParentNode.RemoveChild(address);
+                _fixture.Ui(() => _fixture.Call("sdc_ProjectModified", sdc, 1, project));
+
+                Assert.True(done.WaitOne(10000));
+                // what the director's handler hands to the panels' thread
+                _fixture.Ui(() => { });
+            }
+            finally
+            {
+                svm.ValidatyItemReady -= handler;
+            }
+
+            Assert.Null(_fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/ethernet/lan/addressip"));
+            Assert.True(_fixture.Director.CurrentDevice.IsModified());
+            ValidityItem error = result.GetErrors().Single();
+            Assert.Equal("configuratore/setup/ethernet/lan/addressip", error.Leaf);
+            Assert.Equal(System.Drawing.Color.Red, _fixture.Ui(() => Node(_fixture.Form, "Network").ForeColor));
+            Assert.NotEqual(System.Drawing.Color.Red, _fixture.Ui(() => Node(_fixture.Form, "General").ForeColor));
+        }
+    }
+}
