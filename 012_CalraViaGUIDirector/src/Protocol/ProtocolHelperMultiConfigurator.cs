@@ -139,7 +139,7 @@ namespace CalraVia.GUIDirector.Protocol
                         });
                     break;
                 case OperationType.START_DOWNLOAD:
-                    protocolOperationInfo = new ProtocolOperationInfo(OperationType.START_DOWNLOAD);
+                    protocolOperationInfo = new ProtocolOperationInfo(OperationType.START_DOWNLOAD, fileList);
                     break;
                 case OperationType.START_FW_UPDATE:
                     protocolOperationInfo = new ProtocolOperationInfo(OperationType.START_FW_UPDATE, fileList, 5000);
