@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Runtime.ExceptionServices;
 using System.Threading;
@@ -137,6 +139,29 @@ namespace CalraVia.GUIDirector.Tests
             T result = default(T);
             Ui(() => { result = func(); });
             return result;
+        }
+
+        /// <summary>
+        /// Answers the next message box that the director's thread shows (MessageBox is modal) and keeps its texts.
+        /// Call it on the director's thread, before the call that shows the box.
+        /// </summary>
+        internal List<string> AnswerNextMessage(DialogResult answer)
+        {
+            List<string> texts = new List<string>();
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 200 };
+            timer.Tick += (sender, e) =>
+            {
+                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f != Form).ToList())
+                {
+                    timer.Stop();
+                    texts.Add(box.Text);
+                    texts.AddRange(box.GetType().GetFields(BindingFlags.NonPublic | BindingFlags.Instance).Where(f => f.FieldType == typeof(string)).Select(f => (string)f.GetValue(box)).Where(t => t != null));
+                    box.DialogResult = answer;
+                    box.Close();
+                }
+            };
+            timer.Start();
+            return texts;
         }
 
         internal T Get<T>(string field)

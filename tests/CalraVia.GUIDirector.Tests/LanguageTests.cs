@@ -1,0 +1,51 @@
+using System.Collections.Generic;
+using System.Threading;
+using System.Windows.Forms;
+using CalraVia.GUIDirector.Localization;
+using CalraVia.GUIMasterCommon;
+using Xunit;
+
+namespace CalraVia.GUIDirector.Tests
+{
+    /// <summary>
+    /// Language change through the director: the user confirms, then every module gets the new language.
+    /// </summary>
+    [Collection("Director")]
+    public class LanguageTests
+    {
+        private readonly DirectorFixture _fixture;
+
+        public LanguageTests(DirectorFixture fixture)
+        {
+            _fixture = fixture;
+        }
+
+        [Fact]
+        public void ChangeToItalian_ConfirmedThenEveryModuleSpeaksItalian()
+        {
+            bool confirmed = false;
+            List<string> question = null;
+            try
+            {
+                _fixture.Ui(() =>
+                {
+                    question = _fixture.AnswerNextMessage(DialogResult.Yes);
+                    confirmed = _fixture.Director.guiMaster_ConfirmLanguageChangedRequested(null);
+                    _fixture.Director.guiMaster_GUILanguageChanged(this, "it");
+                });
+
+                Assert.True(confirmed);
+                Assert.Contains(question, t => t.Contains("CalraVia_Configurator"));
+                Assert.Equal("it", AppAttributes.Language);
+                Assert.Equal("it", IniFileManager.GetLanguage());
+                Assert.Equal("Nuovo progetto", Localize.GetString("projectNotSaved"));
+            }
+            finally
+            {
+                _fixture.Ui(() => _fixture.Director.guiMaster_GUILanguageChanged(this, "en"));
+            }
+
+            Assert.Equal("New project", Localize.GetString("projectNotSaved"));
+        }
+    }
+}
