@@ -101,5 +101,21 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Equal("42", received.SelectSingleNode("conf/ko1").InnerText);
             Assert.Equal("skin of the device", File.ReadAllText(Path.Combine(_deviceFolder, "skin.xtz")));
         }
+
+        [Fact]
+        public void DeviceInformation_ComesFromTheDevice()
+        {
+            File.WriteAllText(Path.Combine(_deviceFolder, "info.xml"),
+                "<info><deviceFriendlyName>MH200N hall</deviceFriendlyName><firmwareVersion>1.0.0</firmwareVersion>" +
+                "<dwnRange>1-9</dwnRange><uplRange>1-9</uplRange><updRange>1-9</updRange><protocol>1</protocol></info>");
+            StartDevice();
+
+            _fixture.Ui(() => _fixture.Director.guiMaster_DeviceInfoRequested(this, null));
+
+            DeviceInformations info = _fixture.Director.LastDeviceInfo.DeviceInformations;
+            Assert.Equal("MH200N hall", info.DeviceFriendlyName);
+            Assert.Equal("1.0.0", info.FirmwareVersion);
+            Assert.Equal("1-9", info.UplRange);
+        }
     }
 }

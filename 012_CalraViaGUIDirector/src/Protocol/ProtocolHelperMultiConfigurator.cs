@@ -149,6 +149,9 @@ namespace CalraVia.GUIDirector.Protocol
                                 protocolOperationInfo.AddRuleTx(rule.Dir, rule.TxAction, rule.ConfDependent);
                             });
                     break;
+                case OperationType.START_GET_DEVICE_INFO:
+                    protocolOperationInfo = new ProtocolOperationInfo(OperationType.START_GET_DEVICE_INFO);
+                    break;
                 case OperationType.START_GET_FW_WORKING_MOD:
                     protocolOperationInfo = new ProtocolOperationInfo(OperationType.START_GET_FW_WORKING_MOD, fileList);
                     protocolOperationInfo.XtrFilesRulesTx = extraRules;
