@@ -15,6 +15,9 @@ using CalraVia.GUIMasterCommon;
 using CalraVia.SDC;
 using CalraVia.SdcComponent;
 using Xunit;
+using Xunit.Abstractions;
+
+[assembly: TestCollectionOrderer("CalraVia.GUIDirector.Tests.ExitLastOrderer", "CalraVia.GUIDirector.Tests")]
 
 namespace CalraVia.GUIDirector.Tests
 {
@@ -28,39 +31,61 @@ namespace CalraVia.GUIDirector.Tests
     {
         internal static readonly string Here = Path.GetDirectoryName(typeof(DirectorFixture).Assembly.Location);
 
-        private readonly Thread _ui;
+        private static readonly object _lock = new object();
+        private static Thread _ui;
+        private static Form _form;
+        private static Managers.GUIDirector _director;
+        private static Exception _initError;
 
-        internal readonly Form Form = new Form();
+        /// <summary>The form that holds the SDC panel (the main window would dock it).</summary>
+        internal Form Form
+        {
+            get { return _form; }
+        }
 
-        internal Managers.GUIDirector Director { get; private set; }
+        /// <summary>The one director of the test run: the collections share it (the exit test ends it, last).</summary>
+        internal Managers.GUIDirector Director
+        {
+            get { return _director; }
+        }
 
         /// <summary>Where Init stopped under Mono.</summary>
-        internal Exception InitError { get; private set; }
+        internal Exception InitError
+        {
+            get { return _initError; }
+        }
 
         public DirectorFixture()
         {
-            Exception error = null;
-            ManualResetEvent ready = new ManualResetEvent(false);
-            _ui = new Thread(() =>
+            lock (_lock)
             {
-                try
+                if (_ui != null)
+                    return;
+
+                Exception error = null;
+                ManualResetEvent ready = new ManualResetEvent(false);
+                _form = new Form();
+                _ui = new Thread(() =>
                 {
-                    Start();
-                }
-                catch (Exception ex)
-                {
-                    error = ex;
-                }
-                ready.Set();
-                if (error == null)
-                    Application.Run(Form);
-            });
-            _ui.SetApartmentState(ApartmentState.STA);
-            _ui.IsBackground = true;
-            _ui.Start();
-            ready.WaitOne();
-            if (error != null)
-                ExceptionDispatchInfo.Capture(error).Throw();
+                    try
+                    {
+                        Start();
+                    }
+                    catch (Exception ex)
+                    {
+                        error = ex;
+                    }
+                    ready.Set();
+                    if (error == null)
+                        Application.Run(_form);
+                });
+                _ui.SetApartmentState(ApartmentState.STA);
+                _ui.IsBackground = true;
+                _ui.Start();
+                ready.WaitOne();
+                if (error != null)
+                    ExceptionDispatchInfo.Capture(error).Throw();
+            }
         }
 
         private void Start()
@@ -69,14 +94,14 @@ namespace CalraVia.GUIDirector.Tests
             GenericUtilities.ExtractAppParamsXml(Path.Combine(Here, "AppParams.dll"), Path.Combine(Path.GetTempPath(), "appParams.xml"));
             Program.CreateIni();
 
-            Director = new Managers.GUIDirector();
+            _director = new Managers.GUIDirector();
             try
             {
-                Director.Init();
+                _director.Init();
             }
             catch (TypeLoadException ex)
             {
-                InitError = ex;
+                _initError = ex;
             }
 
             if (InitError != null)
@@ -199,14 +224,26 @@ namespace CalraVia.GUIDirector.Tests
 
         public void Dispose()
         {
-            if (Form.IsHandleCreated)
-                Form.BeginInvoke((MethodInvoker)Form.Close);
-            _ui.Join(5000);
+            // the director's thread is a background thread: it ends with the test run
         }
     }
 
     [CollectionDefinition("Director")]
     public class DirectorCollection : ICollectionFixture<DirectorFixture>
     {
+    }
+
+    /// <summary>The exit ends the director: its collection runs after the others.</summary>
+    [CollectionDefinition("Exit")]
+    public class ExitCollection : ICollectionFixture<DirectorFixture>
+    {
+    }
+
+    public class ExitLastOrderer : ITestCollectionOrderer
+    {
+        public IEnumerable<ITestCollection> OrderTestCollections(IEnumerable<ITestCollection> testCollections)
+        {
+            return testCollections.OrderBy(c => c.DisplayName == "Exit" ? 1 : 0);
+        }
     }
 }
