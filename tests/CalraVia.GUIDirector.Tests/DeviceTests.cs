@@ -117,5 +117,30 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Equal("1.0.0", info.FirmwareVersion);
             Assert.Equal("1-9", info.UplRange);
         }
+    
+        [Fact]
+        public void FirmwareUpdate_SendsTheServicePackFilesToTheDevice()
+        {
+            string pack = Path.Combine(_work, "pack");
+            Directory.CreateDirectory(pack);
+            File.WriteAllText(Path.Combine(pack, "firmware.bin"), "firmware 1.0.1");
+            string servicePack = Path.Combine(_work, "MH200N_1.0.1.zip");
+            BTUtil.Zip(servicePack, "sp-pwd", pack, "*.*");
+            StartDevice();
+            // the service pack the user chose for the device
+            AppHelper.Mdev.DeviceInfos.First().ServicePackFullPath = servicePack;
+
+            try
+            {
+                _fixture.Ui(() => _fixture.Director.guiMaster_UpdateFirmwareRequested(this, null));
+            }
+            finally
+            {
+                AppHelper.Mdev.DeviceInfos.First().ServicePackFullPath = null;
+            }
+
+            Assert.True(_fixture.Director.LastDeviceInfo.Operations.All(o => o.OperationCorrectlyCompleted), _fixture.Director.LastDeviceInfo.Operations[0].ErrorMessage);
+            Assert.Equal("firmware 1.0.1", File.ReadAllText(Path.Combine(_deviceFolder, "firmware.bin")));
+        }
     }
 }
