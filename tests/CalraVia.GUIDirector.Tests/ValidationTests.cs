@@ -1,7 +1,9 @@
+using System.Collections.Generic;
 using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
 using System.Xml;
+using CalraVia.Core.ParametersManagement;
 using CalraVia.Core.Validation.ProjectsValidity;
 using CalraVia.SDC;
 using Xunit;
@@ -81,6 +83,38 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Equal("configuratore/setup/ethernet/lan/addressip", error.Leaf);
             Assert.Equal(System.Drawing.Color.Red, _fixture.Ui(() => Node(_fixture.Form, "Network").ForeColor));
             Assert.NotEqual(System.Drawing.Color.Red, _fixture.Ui(() => Node(_fixture.Form, "General").ForeColor));
+        }
+    
+        private static GenericTreeItem Item(string id, string text, bool shown)
+        {
+            return new GenericTreeItem { LinkedItem = new GenericItem { Id = id }, Desc = text, IsChecked = shown };
+        }
+
+        [Fact]
+        public void ModbusNodesVisibility_HidesAndShowsThePanelsNodes()
+        {
+            GenericTreeItem root = Item("general", "General", true);
+            root.Children.Add(Item("network", "Network", false));
+
+            bool hidden;
+            try
+            {
+                _fixture.Ui(() => _fixture.Director.guiMaster_ModBasNodesVisibilityChanged(this, new List<GenericTreeItem> { root }));
+                hidden = _fixture.Ui(() => Node(_fixture.Form, "Network") == null);
+            }
+            finally
+            {
+                // shown again; the tree shows it at its next drawing (the step drawn again)
+                root.Children[0].IsChecked = true;
+                _fixture.Ui(() =>
+                {
+                    _fixture.Director.guiMaster_ModBasNodesVisibilityChanged(this, new List<GenericTreeItem> { root });
+                    _fixture.Get<SDCManager>("_sdc").GoToStep(0);
+                });
+            }
+
+            Assert.True(hidden);
+            Assert.NotNull(_fixture.Ui(() => Node(_fixture.Form, "Network")));
         }
     }
 }
