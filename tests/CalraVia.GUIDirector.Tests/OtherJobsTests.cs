@@ -44,9 +44,12 @@ namespace CalraVia.GUIDirector.Tests
                 _fixture.Director.guiMaster_ChangeDeviceRequested(this, null);
             });
 
+            // the second device of appParams (Modbus), then the first again
             Assert.NotSame(before, AppHelper.Mdev);
-            Assert.Equal(ManagedProtocolProvider.BTESU, AppHelper.Mdev.ManagedProtocolProvider);
+            Assert.Equal(ManagedProtocolProvider.MODBUS, AppHelper.Mdev.ManagedProtocolProvider);
             Assert.Equal("MH200N project", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
+            _fixture.Ui(() => _fixture.Director.guiMaster_ChangeDeviceRequested(this, null));
+            Assert.Equal(ManagedProtocolProvider.BTESU, AppHelper.Mdev.ManagedProtocolProvider);
 
             _fixture.Ui(() =>
             {

@@ -411,6 +411,13 @@ namespace CalraVia.GUIDirector.Managers
 
         internal void guiMaster_UpdateFirmwareRequested(object sender, object param)
         {
+            ModbusManager modbus = _protocolManager as ModbusManager;
+            if (modbus != null)
+            {
+                bool done;
+                modbus.UpdateFirmware(modbus.GetProtocolManagerInstance(), Owner, out done, null, null);
+                return;
+            }
             RunDeviceOperation(OperationType.START_FW_UPDATE, new List<BTFileInfo>(), _deviceAttributes.ExtraFilesWithRules.GetRulesForFWUpdate());
         }
 
@@ -458,7 +465,8 @@ namespace CalraVia.GUIDirector.Managers
             ModbusManager modbus = _protocolManager as ModbusManager;
             if (modbus == null)
                 throw new CalraVia.Core.Exceptions.BTException(Localize.GetString("err.NotImplementedOperationForProtocol", "Tests", _deviceAttributes.Protocol.ToString()));
-            _guiMaster.SelectAndExecuteTests(modbus.GetProtocolManagerInstance(), null);
+            CalraVia.Protocol.ProtocolManager.ProtocolManager protocolManager = modbus.GetProtocolManagerInstance();
+            _guiMaster.SelectAndExecuteTests(protocolManager, CalraVia.Protocol.ProtocolManager.Model.Tests.Tests.Load(protocolManager.CurrentProtocolProvider.DeviceDescriptionFile));
         }
 
         private object sdc_GetDataForControlEvent(object arg)
@@ -468,6 +476,24 @@ namespace CalraVia.GUIDirector.Managers
 
         private void protocolManager_ParametersUpdated(ParametersTree pars)
         {
+            // monitoring reads on a thread of its own: the values go to the panels on the thread that made them
+            Control ui = (Control)Owner ?? (_sdc != null ? _sdc.Sdc : null);
+            if (ui != null && ui.InvokeRequired)
+            {
+                ui.BeginInvoke(new CalraVia.Protocol.ProtocolManager.Providers.ParametersUpdatedhandler(protocolManager_ParametersUpdated), pars);
+                return;
+            }
+
+            if (_sdc != null)
+            {
+                Hashtable values = new Hashtable();
+                foreach (GenericTreeItem category in pars.NodesTreeWithCategoriesAndParameters[0].Children)
+                {
+                    foreach (GenericTreeItem parameter in category.Children)
+                        values[parameter.LinkedItem.Id] = ((GenericParameter)parameter.LinkedItem).Value;
+                }
+                _sdc.UpdateValues(values);
+            }
             if (_guiMaster != null)
                 _guiMaster.SetModBusNodeList(GenericUtilities.GetModbusNodeList());
         }
@@ -502,8 +528,17 @@ namespace CalraVia.GUIDirector.Managers
             return true;
         }
 
+        /// <summary>
+        /// The next device of appParams/devices (after the last, the first again), with a new project.
+        /// </summary>
         internal void guiMaster_ChangeDeviceRequested(object sender, object param)
         {
+            string[] ids = GenericUtilities.PropertyParser.GetNodeChildrenAttributeValueList("appParams/devices", "id");
+            string id = ids[(Array.IndexOf(ids, _deviceAttributes.DeviceType.DeviceTypeId.ToString()) + 1) % ids.Length];
+            _deviceAttributes = AppAttributes.GetDeviceAttribute(id);
+            Guid guid = Guid.NewGuid();
+            _dataFlow.CreateDeviceDataFlowHelper(guid, id);
+            _dataFlow.SetCurrentGuid(guid);
             _protocolManager.Dispose();
             CreateProtocolManager();
             guiMaster_NewProjectRequested(sender, null);

@@ -139,6 +139,18 @@ namespace CalraVia.GUIDirector.Protocol.ProtocolManagers
             }
        
             _protocolManager = new CalraVia.Protocol.ProtocolManager.ProtocolManager();
+
+            // the device of appParams, on the serial port of the ini file ([Modbus] ComPort: port COM<n>, 1 until set)
+            ModbusProtocolInfos protocolInformations = (ModbusProtocolInfos)DeviceAttributes.ProtocolInformations;
+            _protocolManager.CurrentProtocolProvider.DeviceAddress = int.Parse(protocolInformations.DeviceAddress);
+            _protocolManager.CurrentProtocolProvider.BaudRate = int.Parse(protocolInformations.Bauderate);
+            _protocolManager.CurrentProtocolProvider.DeviceDescriptionFile = Path.Combine(Path.GetDirectoryName(typeof(ModbusManager).Assembly.Location), protocolInformations.ConfFilePath, "DeviceDescription.xml");
+            if (!IniFileManager.HasEntry("Modbus", "ComPort"))
+            {
+                IniFileManager.SetValue("Modbus", "ComPort", "1");
+            }
+            _protocolManager.CurrentProtocolProvider.ComPortNum = int.Parse(IniFileManager.GetValue("Modbus", "ComPort"));
+
             AssignProtocolManagerEvents();
         }
 
@@ -174,6 +186,8 @@ namespace CalraVia.GUIDirector.Protocol.ProtocolManagers
 
         void _protocolManager_ParametersUpdated(ParametersTree pars)
         {
+            // the tree read is the device's parameters (GenericUtilities.GetModbusNodeList)
+            AppHelper.Mdev.DeviceInfos[0].DeviceParametersSet = pars;
             if (_parametersUpdated != null)
             {
                 _parametersUpdated(pars);
