@@ -7,6 +7,7 @@ using System.Runtime.ExceptionServices;
 using System.Threading;
 using System.Windows.Forms;
 using CalraVia.Core.Resources;
+using CalraVia.GUI.PlantManager;
 using CalraVia.GUIDirector.DataFlow;
 using CalraVia.GUIDirector.Factories;
 using CalraVia.GUIDirector.Localization;
@@ -124,6 +125,11 @@ namespace CalraVia.GUIDirector.Tests
             Set("_sdc", sdc);
             sdc.ProjectModified += (ProjectModifiedEventHandler)Handler(typeof(ProjectModifiedEventHandler), "sdc_ProjectModified");
 
+            // the plant manager as CreateModules makes it (its WPF panel is made on first use only)
+            PlantManagerManager plantManager = new PlantManagerManager();
+            Set("_plantManager", plantManager);
+            plantManager.DeviceDropped += (DeviceDroppedEventHandler)Handler(typeof(DeviceDroppedEventHandler), "plantManager_DeviceDropped");
+
             Call("CreateProtocolManager");
 
             PlantDataFlowHelper dataFlow = Get<PlantDataFlowHelper>("_dataFlow");
@@ -187,6 +193,38 @@ namespace CalraVia.GUIDirector.Tests
             };
             timer.Start();
             return texts;
+        }
+
+        /// <summary>
+        /// Answers the next file dialogs that the director's thread shows, one file name each (the dialog's name box
+        /// and its Open/Save button). Call it on the director's thread, before the call that shows them.
+        /// </summary>
+        internal void AnswerFileDialogs(params string[] fileNames)
+        {
+            Queue<string> names = new Queue<string>(fileNames);
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 200 };
+            timer.Tick += (sender, e) =>
+            {
+                Form box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f != Form);
+                if (box == null)
+                    return;
+                object dialog = Member(box, "owner");
+                ((Control)Member(dialog, "fileNameComboBox")).Text = names.Dequeue();
+                ((Button)Member(dialog, "openSaveButton")).PerformClick();
+                if (names.Count == 0)
+                    timer.Stop();
+            };
+            timer.Start();
+        }
+
+        private static object Member(object target, string name)
+        {
+            for (Type type = target.GetType(); ; type = type.BaseType)
+            {
+                FieldInfo field = type.GetField(name, BindingFlags.NonPublic | BindingFlags.Instance);
+                if (field != null)
+                    return field.GetValue(target);
+            }
         }
 
         internal T Get<T>(string field)

@@ -1,9 +1,11 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Xml;
 using CalraVia.Core.Utils;
+using CalraVia.GUI.PlantManager;
 using CalraVia.GUI.PlantManager.Model;
 using CalraVia.GUIDirector.DataFlow;
 using Xunit;
@@ -11,7 +13,8 @@ using Xunit;
 namespace CalraVia.GUIDirector.Tests
 {
     /// <summary>
-    /// The plant jobs through the director: new plant, devices added, plant saved with its devices, a device configured.
+    /// The plant jobs through the director: new plant, devices added, plant saved with its devices, a device configured;
+    /// plant opened; select all, then export, import and removal of the selected devices.
     /// </summary>
     [Collection("Director")]
     public class PlantTests : IDisposable
@@ -27,6 +30,15 @@ namespace CalraVia.GUIDirector.Tests
 
         public void Dispose()
         {
+            // the other tests work on a project of the first device, as the start makes one
+            PlantDataFlowHelper dataFlow = _fixture.Get<PlantDataFlowHelper>("_dataFlow");
+            if (dataFlow.CurrentDeviceDataFlowHelper == null)
+            {
+                Guid guid = Guid.NewGuid();
+                dataFlow.CreateDeviceDataFlowHelper(guid, "1");
+                dataFlow.SetCurrentGuid(guid);
+                _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
+            }
             BTUtil.SafeDeleteDirectory(_work);
         }
 
@@ -66,6 +78,82 @@ namespace CalraVia.GUIDirector.Tests
             _fixture.Ui(() => _fixture.Director.guiMaster_ConfigureDeviceRequested(this, garden));
             Assert.Equal(garden.Guid, _fixture.Director.CurrentDevice.GetGuid());
             Assert.Equal("Garden project", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
+        }
+
+        private static Device NewDevice()
+        {
+            return new Device { Guid = Guid.NewGuid(), Id = "1", DeviceType = "MH200N" };
+        }
+
+        private static string ProjectName(PlantDataFlowHelper dataFlow, Guid guid)
+        {
+            return dataFlow.GetDeviceDataFlowHelper(guid).GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText;
+        }
+
+        [Fact]
+        public void OpenPlant_BringsBackItsDevicesToThePlantManager()
+        {
+            string file = Path.Combine(_work, "saved.plz");
+            PlantDataFlowHelper dataFlow = _fixture.Get<PlantDataFlowHelper>("_dataFlow");
+            PlantManagerManager plantManager = _fixture.Get<PlantManagerManager>("_plantManager");
+            Device hall = NewDevice();
+
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_NewPlantRequested(this, null);
+                _fixture.Director.guiMaster_AddDeviceRequested(this, hall);
+                _fixture.AnswerFileDialogs(file);
+                _fixture.Director.guiMaster_SavePlantRequested(this, true);
+                _fixture.Director.guiMaster_NewPlantRequested(this, null);
+            });
+            Assert.Empty(plantManager.Devices);
+
+            _fixture.Ui(() =>
+            {
+                _fixture.AnswerFileDialogs(file);
+                _fixture.Director.guiMaster_OpenPlantRequested(this, null);
+            });
+
+            Assert.Equal(new[] { hall.Guid }, dataFlow.GetDevices().Select(d => d.Guid).ToArray());
+            Assert.Equal(new[] { hall.Guid }, plantManager.Devices.Select(d => d.Guid).ToArray());
+        }
+
+        [Fact]
+        public void SelectAll_ThenExportImportAndRemoveTheSelectedDevices()
+        {
+            string[] files = { Path.Combine(_work, "hall.xtz"), Path.Combine(_work, "garden.xtz") };
+            PlantDataFlowHelper dataFlow = _fixture.Get<PlantDataFlowHelper>("_dataFlow");
+            PlantManagerManager plantManager = _fixture.Get<PlantManagerManager>("_plantManager");
+            Device hall = NewDevice();
+            Device garden = NewDevice();
+
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_NewPlantRequested(this, null);
+                _fixture.Director.guiMaster_AddDeviceRequested(this, hall);
+                _fixture.Director.guiMaster_AddDeviceRequested(this, garden);
+                dataFlow.SetProjectName(hall.Guid, "Hall");
+                dataFlow.SetProjectName(garden.Guid, "Garden");
+                // the GUIMaster's select all
+                plantManager.SelectAll(true);
+                _fixture.AnswerFileDialogs(files);
+                _fixture.Director.guiMaster_ExportDeviceRequested(this, new List<bool> { false, false });
+            });
+            Assert.Equal(2, plantManager.SelectedDevices.Count);
+            Assert.All(files, f => Assert.True(File.Exists(f)));
+
+            // imported the other way round
+            _fixture.Ui(() =>
+            {
+                _fixture.AnswerFileDialogs(files[1], files[0]);
+                _fixture.Director.guiMaster_ImportDeviceRequested(this, null);
+            });
+            Assert.Equal("Garden", ProjectName(dataFlow, hall.Guid));
+            Assert.Equal("Hall", ProjectName(dataFlow, garden.Guid));
+
+            _fixture.Ui(() => _fixture.Director.guiMaster_RemoveDeviceRequested(this, null));
+            Assert.Empty(dataFlow.GetDevices());
+            Assert.Empty(plantManager.Devices);
         }
     }
 }

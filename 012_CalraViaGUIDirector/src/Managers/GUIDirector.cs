@@ -575,6 +575,8 @@ namespace CalraVia.GUIDirector.Managers
         internal void guiMaster_NewPlantRequested(object sender, object param)
         {
             _dataFlow.NewPlant();
+            if (_plantManager != null)
+                _plantManager.Devices.Clear();
         }
 
         internal void guiMaster_OpenPlantRequested(object sender, object param)
@@ -582,6 +584,7 @@ namespace CalraVia.GUIDirector.Managers
             bool cancel, no;
             if (_dataFlow.OpenPlant(null, Owner, out cancel, out no) && _plantManager != null)
             {
+                _plantManager.Devices.Clear();
                 foreach (PlantDevice device in _dataFlow.GetDevices())
                     _plantManager.AddDevice(new Device { Guid = device.Guid, Id = device.DeviceId, DeviceType = device.DeviceType, ProjectName = device.ProjectName, MacAddress = device.MacAddress, PasswordOpen = device.PasswordOpen, ServicePack = device.ServicePack });
             }
@@ -613,11 +616,14 @@ namespace CalraVia.GUIDirector.Managers
             if (device == null && _deviceSelector != null)
                 return;
             _dataFlow.AddDevice(device, null, AddDeviceMode.AddDevice);
+            if (_plantManager != null)
+                _plantManager.AddDevice(device);
         }
 
         private void plantManager_DeviceDropped(Device device)
         {
             _dataFlow.AddDevice(device, null, AddDeviceMode.DragDrop);
+            _plantManager.AddDevice(device);
         }
 
         internal void guiMaster_RemoveDeviceRequested(object sender, object param)
