@@ -1,13 +1,15 @@
 using System.Collections.Generic;
+using System.Drawing;
 using System.Windows.Forms;
 using CalraVia.GUIDirector.Managers;
+using CalraVia.GUIDirector.Utilities;
 using CalraVia.Protocol.ProtocolManager.Model;
 using Xunit;
 
 namespace CalraVia.GUIDirector.Tests
 {
     /// <summary>
-    /// About, change of device and the initial menu through the director.
+    /// About, the default theme found at the start, change of device and the initial menu through the director.
     /// </summary>
     [Collection("Director")]
     public class OtherJobsTests
@@ -31,6 +33,16 @@ namespace CalraVia.GUIDirector.Tests
             });
 
             Assert.Contains(message, t => t.Contains("CalraVia_Configurator 1.0.0") && t.Contains("calravia.example"));
+        }
+
+        [Fact]
+        public void Start_FindsTheDefaultThemeBesideTheProgram()
+        {
+            Control panel = new Control { Tag = "nothingPanel", BackColor = Color.Red };
+
+            GenericUtilities.ThemeParser.ApplyTheme(panel);
+
+            Assert.Equal(Color.FromArgb(255, 255, 255).ToArgb(), panel.BackColor.ToArgb());
         }
 
         [Fact]
