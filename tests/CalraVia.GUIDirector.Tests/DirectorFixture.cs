@@ -63,6 +63,10 @@ namespace CalraVia.GUIDirector.Tests
                 if (_ui != null)
                     return;
 
+                // Mono's file dialogs remember their last folder in ~/.mono/mwf_config and spin without end when
+                // that folder is gone, as the plant tests' work folders are after their run: start without it.
+                File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "mwf_config"));
+
                 Exception error = null;
                 ManualResetEvent ready = new ManualResetEvent(false);
                 _form = new Form();
