@@ -7,7 +7,6 @@
 // anywhere in the tree: UpdADDCentrale and ValidateNewVerVigik report that, and
 // GetVersionCentrValues gives empty values.
 using System.Collections.Generic;
-using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -138,7 +137,7 @@ namespace AccessProject
 
         private bool Write(string motPath)
         {
-            SortedDictionary<int, byte[]> pages = ReadMot(motPath);
+            SortedDictionary<int, byte[]> pages = M16CBoot.MotFile.ReadPages(motPath);
             int done = 0, max = pages.Count;
             foreach (KeyValuePair<int, byte[]> page in pages)
             {
@@ -157,28 +156,6 @@ namespace AccessProject
                     Notify(ref id, ref done, ref max);
             }
             return true;
-        }
-
-        private static SortedDictionary<int, byte[]> ReadMot(string motPath)
-        {
-            var pages = new SortedDictionary<int, byte[]>();
-            foreach (string line in File.ReadAllLines(motPath))
-            {
-                if (line.Length < 4 || line[0] != 'S' || line[1] < '1' || line[1] > '3')
-                    continue;
-                int addressBytes = line[1] - '0' + 1;
-                int count = int.Parse(line.Substring(2, 2), NumberStyles.HexNumber);
-                int address = int.Parse(line.Substring(4, addressBytes * 2), NumberStyles.HexNumber);
-                for (int i = 0; i < count - addressBytes - 1; i++)
-                {
-                    int at = address + i;
-                    byte[] page;
-                    if (!pages.TryGetValue(at & ~0xFF, out page))
-                        pages[at & ~0xFF] = page = Enumerable.Repeat((byte)0xFF, 256).ToArray();
-                    page[at & 0xFF] = byte.Parse(line.Substring(4 + addressBytes * 2 + i * 2, 2), NumberStyles.HexNumber);
-                }
-            }
-            return pages;
         }
 
         private int Exchange(byte command)
