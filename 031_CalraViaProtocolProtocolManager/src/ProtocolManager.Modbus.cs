@@ -1,5 +1,4 @@
 using System;
-using System.Collections;
 using System.Globalization;
 using System.IO;
 using System.Text;
@@ -77,7 +76,7 @@ namespace CalraVia.Protocol.ProtocolManager
                     arg = PrintParameters(ReadParameters());
                     break;
                 case BackgroundOperationType.ModbusHandlerGetDataForControl:
-                    arg = Values(ReadParameters());
+                    arg = ReadParameters().GetValues();
                     break;
                 case BackgroundOperationType.OP_LAUNCH_MODBUS_TEST:
                     arg = RunTest((ModbusTest)arg);
@@ -225,19 +224,6 @@ namespace CalraVia.Protocol.ProtocolManager
             string fileName = Path.Combine(Path.GetTempPath(), "ModbusValues_" + DateTime.Now.ToString("yyyyMMdd_HHmmss_fff", CultureInfo.InvariantCulture) + ".txt");
             File.WriteAllText(fileName, text.ToString());
             return fileName;
-        }
-
-        private static Hashtable Values(ParametersTree pars)
-        {
-            Hashtable values = new Hashtable();
-            foreach (GenericTreeItem category in pars.NodesTreeWithCategoriesAndParameters[0].Children)
-            {
-                foreach (GenericTreeItem parameter in category.Children)
-                {
-                    values[parameter.LinkedItem.Id] = ((GenericParameter)parameter.LinkedItem).Value;
-                }
-            }
-            return values;
         }
 
         /// <summary>

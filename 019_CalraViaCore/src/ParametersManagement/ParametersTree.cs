@@ -1,3 +1,4 @@
+using System.Collections;
 using System.Collections.Generic;
 
 namespace CalraVia.Core.ParametersManagement
@@ -17,5 +18,21 @@ namespace CalraVia.Core.ParametersManagement
         /// The categories and parameters as a tree (first item: the root)
         /// </summary>
         public List<GenericTreeItem> NodesTreeWithCategoriesAndParameters { get; set; }
+
+        /// <summary>
+        /// The values of the parameters (the children of the root's categories), by parameter id
+        /// </summary>
+        public Hashtable GetValues()
+        {
+            Hashtable values = new Hashtable();
+            foreach (GenericTreeItem category in NodesTreeWithCategoriesAndParameters[0].Children)
+            {
+                foreach (GenericTreeItem parameter in category.Children)
+                {
+                    values[parameter.LinkedItem.Id] = ((GenericParameter)parameter.LinkedItem).Value;
+                }
+            }
+            return values;
+        }
     }
 }
