@@ -88,7 +88,7 @@ namespace CalraVia.Protocol.ProtocolManager
             switch (operation.OperationType)
             {
                 case OperationType.START_FW_UPDATE:
-                    string password = btesu != null ? btesu.ServicePackPassword : (device as PELSARIOSingleDeviceInfo)?.ServicePackPassword;
+                    string password = btesu != null ? btesu.ServicePackPassword : pelsario?.ServicePackPassword;
                     FirmwareOperations.UpdateFirmware(this, device, operation, password, tmpFolder, logLevel);
                     return;
                 case OperationType.START_UPLOAD when btesu != null:

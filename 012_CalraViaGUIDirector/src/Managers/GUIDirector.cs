@@ -275,13 +275,8 @@ namespace CalraVia.GUIDirector.Managers
 
         private void svm_ValidatyItemReady(ProjectValidity projectValidity)
         {
-            // the SVM validates on a thread of its own: the results go to the panels on the thread that made them
-            Control ui = (Control)Owner ?? (_sdc != null ? _sdc.Sdc : null);
-            if (ui != null && ui.InvokeRequired)
-            {
-                ui.BeginInvoke(new CalraVia.SVM.ValidatyItemReadyEventHandler(svm_ValidatyItemReady), projectValidity);
+            if (PostedToUiThread(new CalraVia.SVM.ValidatyItemReadyEventHandler(svm_ValidatyItemReady), projectValidity))
                 return;
-            }
 
             ProjectValidityGroup group = new ProjectValidityGroup { projectValidity };
             if (_validityManager != null)
@@ -290,6 +285,19 @@ namespace CalraVia.GUIDirector.Managers
                 _sdc.ProjectValidated(group);
             if (_guiMaster != null)
                 _guiMaster.SetProjectValidity(!projectValidity.GetErrors().Any() && !projectValidity.GetBlocking().Any());
+        }
+
+        /// <summary>
+        /// The SVM validates and monitoring reads on threads of their own: their results go to the panels on the
+        /// thread that made them. True when the handler has been posted there, to run again with arg.
+        /// </summary>
+        private bool PostedToUiThread(Delegate handler, object arg)
+        {
+            Control ui = (Control)Owner ?? (_sdc != null ? _sdc.Sdc : null);
+            if (ui == null || !ui.InvokeRequired)
+                return false;
+            ui.BeginInvoke(handler, arg);
+            return true;
         }
 
         private void validityManager_VMValidityItemDoubleClick(ValidityItem item)
@@ -476,24 +484,11 @@ namespace CalraVia.GUIDirector.Managers
 
         private void protocolManager_ParametersUpdated(ParametersTree pars)
         {
-            // monitoring reads on a thread of its own: the values go to the panels on the thread that made them
-            Control ui = (Control)Owner ?? (_sdc != null ? _sdc.Sdc : null);
-            if (ui != null && ui.InvokeRequired)
-            {
-                ui.BeginInvoke(new CalraVia.Protocol.ProtocolManager.Providers.ParametersUpdatedhandler(protocolManager_ParametersUpdated), pars);
+            if (PostedToUiThread(new CalraVia.Protocol.ProtocolManager.Providers.ParametersUpdatedhandler(protocolManager_ParametersUpdated), pars))
                 return;
-            }
 
             if (_sdc != null)
-            {
-                Hashtable values = new Hashtable();
-                foreach (GenericTreeItem category in pars.NodesTreeWithCategoriesAndParameters[0].Children)
-                {
-                    foreach (GenericTreeItem parameter in category.Children)
-                        values[parameter.LinkedItem.Id] = ((GenericParameter)parameter.LinkedItem).Value;
-                }
-                _sdc.UpdateValues(values);
-            }
+                _sdc.UpdateValues(pars.GetValues());
             if (_guiMaster != null)
                 _guiMaster.SetModBusNodeList(GenericUtilities.GetModbusNodeList());
         }
