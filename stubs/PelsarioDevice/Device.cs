@@ -1,11 +1,13 @@
 // Stands in for the Pelsario device (intercom/panel) at the other end of the serial line, which is
 // not to be had here. It speaks the link layer of Nit.Pelsario.Comm.Serial and keeps a configuration:
-// an Execute frame is acknowledged and its PD and INFO kept under its FC (blocks, PD[0] with 0x10,
-// are joined first); an Ask frame is answered with a Response frame of what is kept under its FC,
-// or NACK when nothing is; a frame with a wrong FCS gets NACK.
+// an Execute frame is acknowledged and its PD and INFO kept under its FC, a page each (blocks, PD[0]
+// with 0x10, are joined first); an Ask frame is answered with a Response frame of the page kept last
+// under its FC whose INFO starts with the Ask's INFO (its index), or NACK when none is; a frame with a
+// wrong FCS gets NACK.
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using Nit.Pelsario.Comm.Serial;
 
 namespace PelsarioDevice
@@ -17,7 +19,7 @@ namespace PelsarioDevice
         private const byte RESPONSE = 0x7F;
 
         private readonly SerialIO _link = new SerialIO();
-        private readonly Dictionary<string, SerialIO.MessageDataStruct> _kept = new Dictionary<string, SerialIO.MessageDataStruct>();
+        private readonly Dictionary<string, List<SerialIO.MessageDataStruct>> _kept = new Dictionary<string, List<SerialIO.MessageDataStruct>>();
         private readonly MemoryStream _blocks = new MemoryStream();
 
         /// <summary>Every frame received, in order.</summary>
@@ -31,13 +33,13 @@ namespace PelsarioDevice
                 throw new IOException("Cannot open " + portPath);
         }
 
-        /// <summary>The INFO kept under <paramref name="fc"/>, or null.</summary>
+        /// <summary>The INFO of the page kept last under <paramref name="fc"/>, or null.</summary>
         public byte[] Kept(params byte[] fc)
         {
             lock (_kept)
             {
-                SerialIO.MessageDataStruct frame;
-                return _kept.TryGetValue(BitConverter.ToString(fc), out frame) ? frame.fieldINFO : null;
+                SerialIO.MessageDataStruct? frame = Page(BitConverter.ToString(fc), null);
+                return frame.HasValue ? frame.Value.fieldINFO : null;
             }
         }
 
@@ -46,8 +48,32 @@ namespace PelsarioDevice
         {
             lock (_kept)
             {
-                _kept[BitConverter.ToString(fc)] = new SerialIO.MessageDataStruct { fieldFT = EXECUTE, fieldFC = fc, fieldPD = pd, fieldINFO = info };
+                Store(BitConverter.ToString(fc), new SerialIO.MessageDataStruct { fieldFT = EXECUTE, fieldFC = fc, fieldPD = pd, fieldINFO = info });
             }
+        }
+
+        private void Store(string fc, SerialIO.MessageDataStruct frame)
+        {
+            List<SerialIO.MessageDataStruct> pages;
+            if (!_kept.TryGetValue(fc, out pages))
+                _kept[fc] = pages = new List<SerialIO.MessageDataStruct>();
+            pages.Add(frame);
+        }
+
+        /// <summary>The page kept last under <paramref name="fc"/> whose INFO starts with <paramref name="index"/> (any page when null), or null.</summary>
+        private SerialIO.MessageDataStruct? Page(string fc, byte[] index)
+        {
+            List<SerialIO.MessageDataStruct> pages;
+            if (_kept.TryGetValue(fc, out pages))
+            {
+                for (int i = pages.Count - 1; i >= 0; i--)
+                {
+                    byte[] info = pages[i].fieldINFO ?? new byte[0];
+                    if (index == null || (info.Length >= index.Length && index.SequenceEqual(info.Take(index.Length))))
+                        return pages[i];
+                }
+            }
+            return null;
         }
 
         private void Answer(SerialIO.MessageDataStruct frame)
@@ -62,7 +88,7 @@ namespace PelsarioDevice
                 else if (frame.fieldFT == EXECUTE && frame.fieldFC[0] > 0x01)
                 {
                     if ((frame.fieldPD[0] & 0x10) == 0)
-                        _kept[fc] = frame;
+                        Store(fc, frame);
                     else
                     {
                         _blocks.Write(frame.fieldINFO, 0, frame.fieldINFO.Length);
@@ -70,7 +96,7 @@ namespace PelsarioDevice
                         {
                             frame.fieldINFO = _blocks.ToArray();
                             frame.fieldPD = new byte[] { (byte)(frame.fieldPD[0] & 0x0F), (byte)(_blocks.Length >> 8), (byte)_blocks.Length };
-                            _kept[fc] = frame;
+                            Store(fc, frame);
                             _blocks.SetLength(0);
                         }
                     }
@@ -78,9 +104,9 @@ namespace PelsarioDevice
                 }
                 else if (frame.fieldFT == ASK)
                 {
-                    SerialIO.MessageDataStruct kept;
-                    if (_kept.TryGetValue(fc, out kept))
-                        Send(RESPONSE, kept.fieldFC, kept.fieldPD, kept.fieldINFO);
+                    SerialIO.MessageDataStruct? kept = Page(fc, frame.fieldINFO);
+                    if (kept.HasValue)
+                        Send(RESPONSE, kept.Value.fieldFC, kept.Value.fieldPD, kept.Value.fieldINFO);
                     else
                         Send(EXECUTE, new byte[] { 0x00 }, new byte[] { 0x00 }, null);
                 }

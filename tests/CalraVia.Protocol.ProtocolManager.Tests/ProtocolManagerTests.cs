@@ -137,8 +137,8 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
   <frames><frame name=""ExecuteTime""><id>1</id><ft>7D</ft><fc>66</fc><pd val=""04"">0A1E0001</pd></frame></frames>
   <answers><answer name=""ExecuteAck""><id>9</id><ft>7D</ft><fc>01</fc><pd val=""00""/></answer></answers></download>";
 
-        /// <summary>Runs the operation on a PELSARIO device, as 012's PelsarioManager describes it, with the device stand-in on serial port COM42.</summary>
-        private bool LaunchOnSerialDevice(ProtocolOperationInfo operation, Action<Device> prepare, out Device device, out PELSARIOSingleDeviceInfo pelsario)
+        /// <summary>Runs the operations, one after the other, on a PELSARIO device, as 012's PelsarioManager describes it, with the device stand-in on serial port COM42.</summary>
+        private bool LaunchOnSerialDevice(Action<Device> prepare, out Device device, out PELSARIOSingleDeviceInfo pelsario, params ProtocolOperationInfo[] operations)
         {
             using (var line = new PtyPair("COM42"))
             {
@@ -152,7 +152,8 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
                 pelsario.SetDeviceCodes(null, "0110", "panel");
                 try
                 {
-                    return Launch(pelsario, operation, 42);
+                    PELSARIOSingleDeviceInfo target = pelsario;
+                    return operations.All(operation => Launch(target, operation, 42));
                 }
                 finally
                 {
@@ -171,7 +172,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
             Device device;
             PELSARIOSingleDeviceInfo pelsario;
 
-            Assert.True(LaunchOnSerialDevice(operation, d => d.Keep(new byte[] { 0x66 }, new byte[] { 0x04 }, new byte[] { 7, 45, 0, 2 }), out device, out pelsario), operation.ErrorMessage);
+            Assert.True(LaunchOnSerialDevice(d => d.Keep(new byte[] { 0x66 }, new byte[] { 0x04 }, new byte[] { 7, 45, 0, 2 }), out device, out pelsario, operation), operation.ErrorMessage);
 
             BTFileInfo received = Assert.Single(operation.FileListRx);
             Assert.Equal(Path.Combine(_tmp, "clock.xml"), received.FullPath);
@@ -189,7 +190,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
             Device device;
             PELSARIOSingleDeviceInfo pelsario;
 
-            Assert.True(LaunchOnSerialDevice(operation, d => { }, out device, out pelsario), operation.ErrorMessage);
+            Assert.True(LaunchOnSerialDevice(d => { }, out device, out pelsario, operation), operation.ErrorMessage);
 
             Assert.Equal(new byte[] { 0x0A, 0x1E, 0x00, 0x01 }, device.Kept(0x66));
         }
@@ -201,9 +202,29 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
             Device device;
             PELSARIOSingleDeviceInfo pelsario;
 
-            Assert.True(LaunchOnSerialDevice(operation, d => d.Keep(new byte[] { 0x81 }, new byte[] { 0x03 }, new byte[] { 3, 2, 17 }), out device, out pelsario), operation.ErrorMessage);
+            Assert.True(LaunchOnSerialDevice(d => d.Keep(new byte[] { 0x81 }, new byte[] { 0x03 }, new byte[] { 3, 2, 17 }), out device, out pelsario, operation), operation.ErrorMessage);
 
             Assert.Equal("3.2.17", pelsario.DeviceInformations.FirmwareVersion);
+        }
+
+        [Fact]
+        public void PelsarioDownloadThenUpload_GivesEachPageOfOneKindBackByItsIndex()
+        {
+            string texts = Path.Combine(_work, "texts.xml");
+            File.WriteAllText(texts, @"<download><session name=""Texts""><frame direction=""OUT"">1</frame><answer direction=""IN"">9</answer><frame direction=""OUT"">2</frame><answer direction=""IN"">9</answer></session>
+  <frames><frame name=""ExecuteTextualMessageEx""><id>1</id><ft>7D</ft><fc>72</fc><pd val=""050006"">000001024F4E</pd></frame>
+    <frame name=""ExecuteTextualMessageEx""><id>2</id><ft>7D</ft><fc>72</fc><pd val=""050006"">000101024F4B</pd></frame></frames>
+  <answers><answer name=""ExecuteAck""><id>9</id><ft>7D</ft><fc>01</fc><pd val=""00""/></answer></answers></download>");
+            var download = new ProtocolOperationInfo(OperationType.START_DOWNLOAD) { FileListTx = new List<BTFileInfo> { new BTFileInfo(texts, null) } };
+            var upload = new ProtocolOperationInfo(OperationType.START_UPLOAD, new List<BTFileInfo> { new BTFileInfo(texts, null) }, 5000) { CodeBaseForUploadedFiles = _tmp };
+            Device device;
+            PELSARIOSingleDeviceInfo pelsario;
+
+            Assert.True(LaunchOnSerialDevice(d => { }, out device, out pelsario, download, upload), download.ErrorMessage + upload.ErrorMessage);
+
+            var doc = new System.Xml.XmlDocument();
+            doc.Load(Assert.Single(upload.FileListRx).FullPath);
+            Assert.Equal(new[] { "000001024F4E", "000101024F4B" }, doc.SelectNodes("//frames/frame/pd").Cast<System.Xml.XmlNode>().Select(pd => pd.InnerText));
         }
 
         private static string HexRecord(int address, int type, byte[] data)
