@@ -42,6 +42,8 @@ namespace CalraVia.GUIDirector
 
         /// <summary>
         /// The ini file exists before the appParams are parsed: the Modbus device attributes read their working session from it.
+        /// The shipped Modbus device description goes where the firmware update reads it (protocol/confFilePath of the
+        /// common application data folder).
         /// </summary>
         internal static void CreateIni()
         {
@@ -54,6 +56,14 @@ namespace CalraVia.GUIDirector
             AppFolderManager.SwFriendlyNameWithVersion = AppAttributes.SoftwareNameWithVersion;
             BTUtil.CreateFolder(AppFolderManager.GetFolder(FolderTypes.AppData));
             IniFileManager.CreateIni(Path.Combine(AppFolderManager.GetFolder(FolderTypes.AppData), "app.ini"));
+
+            string confFilePath = GenericUtilities.PropertyParser.GetProperty("appParams/protocol/confFilePath", string.Empty);
+            string description = Path.Combine(Path.GetDirectoryName(typeof(Program).Assembly.Location), confFilePath, "DeviceDescription.xml");
+            if (File.Exists(description))
+            {
+                BTUtil.CreateFolder(Path.Combine(AppFolderManager.AppDataFolder, confFilePath));
+                File.Copy(description, Path.Combine(AppFolderManager.AppDataFolder, confFilePath, "DeviceDescription.xml"), true);
+            }
         }
     }
 }

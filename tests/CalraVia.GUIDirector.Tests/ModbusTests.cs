@@ -121,18 +121,17 @@ namespace CalraVia.GUIDirector.Tests
         [Fact]
         public void FirmwareUpdate_SendsTheFirmwareFileToTheDevice()
         {
-            // the updater reads the description and the firmware in the modbus folder of the common application data
-            string folder = Path.Combine(AppFolderManager.AppDataFolder, "modbus");
-            Directory.CreateDirectory(folder);
-            foreach (string file in new[] { "DeviceDescription.xml", "firmware.bin" })
-                File.Copy(Path.Combine(DirectorFixture.Here, "modbus", file), Path.Combine(folder, file), true);
+            // the updater reads the description that the start put in the modbus folder of the common application
+            // data, and the firmware file the user puts there
+            string firmware = Path.Combine(AppFolderManager.AppDataFolder, "modbus", "firmware.bin");
+            File.Copy(Path.Combine(DirectorFixture.Here, "modbus", "firmware.bin"), firmware, true);
             try
             {
                 _fixture.Ui(() => _fixture.Director.guiMaster_UpdateFirmwareRequested(this, null));
             }
             finally
             {
-                Directory.Delete(folder, true);
+                File.Delete(firmware);
             }
 
             Assert.Equal(1, _device.Registers[100]);
