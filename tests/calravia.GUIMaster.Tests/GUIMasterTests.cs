@@ -220,37 +220,29 @@ namespace calravia.GUIMaster.Tests
         public void LanguageChangeAsksForConfirmationAndRelabelsTheWindow()
         {
             GUIMaster gm = _guiMaster;
-            string italian = Path.Combine(Path.GetDirectoryName(typeof(GUIMaster).Assembly.Location), "GUIMaster.strings.it.txt");
-            File.WriteAllText(italian, "mainForm.menu.file=File (it)\nmainForm.caption.italian=Italiano\nmainForm.caption.english=Inglese\n");
-            try
-            {
-                bool answer = false;
-                var asked = new List<object>();
-                var changed = new List<string>();
-                gm.ConfirmLanguageChangedRequested += language => { asked.Add(language); return answer; };
-                gm.GUILanguageChanged += (sender, language) => { changed.Add(language); return true; };
+            bool answer = false;
+            var asked = new List<object>();
+            var changed = new List<string>();
+            gm.ConfirmLanguageChangedRequested += language => { asked.Add(language); return answer; };
+            gm.GUILanguageChanged += (sender, language) => { changed.Add(language); return true; };
 
-                Menu("it").PerformClick();
-                Assert.Equal(new object[] { "it" }, asked);
-                Assert.Empty(changed);
-                Assert.Equal("File", Menu("menuFile").Text);
+            Menu("it").PerformClick();
+            Assert.Equal(new object[] { "it" }, asked);
+            Assert.Empty(changed);
+            Assert.Equal("Device", Menu("menuDevice").Text);
 
-                answer = true;
-                Menu("it").PerformClick();
-                Assert.Equal(new[] { "it" }, changed);
-                Assert.Equal("File (it)", Menu("menuFile").Text);
-                Assert.Equal("Italiano", Panel("LanguageId").Text);
-                Assert.True(Menu("it").Checked);
-                Assert.Equal("it", IniFileManager.GetLanguage());
+            // the window's own Italian string table
+            answer = true;
+            Menu("it").PerformClick();
+            Assert.Equal(new[] { "it" }, changed);
+            Assert.Equal("Dispositivo", Menu("menuDevice").Text);
+            Assert.Equal("Italiano", Panel("LanguageId").Text);
+            Assert.True(Menu("it").Checked);
+            Assert.Equal("it", IniFileManager.GetLanguage());
 
-                Menu("en").PerformClick();
-                Assert.Equal("File", Menu("menuFile").Text);
-                Assert.Equal(new[] { "it", "en" }, changed);
-            }
-            finally
-            {
-                File.Delete(italian);
-            }
+            Menu("en").PerformClick();
+            Assert.Equal("Device", Menu("menuDevice").Text);
+            Assert.Equal(new[] { "it", "en" }, changed);
         }
 
         [Fact]
