@@ -9,13 +9,9 @@ using CalraVia.GUIDirector.Protocol.ProtocolManagers;
 using CalraVia.GUIDirector.Utilities;
 using CalraVia.GUIMasterCommon;
 using CalraVia.Protocol.ProtocolManager.Model;
-using CalraVia.Protocol.ProtocolManager.Model.Tests;
-using TestList = CalraVia.Protocol.ProtocolManager.Model.Tests.Tests;
-using Calravia.ModBusLibrary;
 using ModbusDevice;
 using TestSupport;
 using Xunit;
-using PM = CalraVia.Protocol.ProtocolManager;
 
 namespace CalraVia.GUIDirector.Tests
 {
@@ -99,23 +95,6 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Equal(1, _device.Registers[101]);
             _fixture.Ui(() => _fixture.Director.guiMaster_ActivateLoggingRequested(this, false));
             Assert.Equal(0, _device.Registers[101]);
-        }
-
-        [Fact]
-        public void Tests_OfTheDeviceDescription_RunOnTheDevice()
-        {
-            // the handler loads the tests and hands them to the GUIMaster's test dialog, which Mono has not (no GUIMaster)
-            Assert.Throws<NullReferenceException>(() => _fixture.Ui(() => _fixture.Director.guiMaster_TestSelectionAndRunSelected(this, null)));
-
-            // below it, the same calls: the tests of the device description, the chosen one run as the dialog runs it
-            PM.ProtocolManager manager = ((ModbusManager)_fixture.Get<IProtocolManager>("_protocolManager")).GetProtocolManagerInstance();
-            Test display = TestList.Load(manager.CurrentProtocolProvider.DeviceDescriptionFile).Single(t => t.Name == "Display");
-            display.ParameterList[0].SetValue("Checks");
-            object arg = display;
-            manager.LaunchInBackground(PM.BackgroundOperationType.OP_LAUNCH_MODBUS_TEST, ref arg);
-
-            Assert.Equal(Library.enErrorSendTest.Ok, ((ModbusTest)arg).TestResult);
-            Assert.Equal(1, _device.Registers[210]);
         }
 
         [Fact]

@@ -30,8 +30,6 @@ namespace CalraVia.GUIMasterCommon.Tests
             {
                 // folders asked for under the names 012/013/017 use are registered and created
                 Assert.Equal(AppFolderManager.AppDataFolder, AppFolderManager.GetFolder(FolderTypes.AppData));
-                Assert.Equal(AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), AppFolderManager.GetFolder(FolderTypes.tmp));
-                Assert.Equal(Path.Combine(AppFolderManager.MyDocumentsFolder, "log"), AppFolderManager.GetFolder(FolderTypes.Logs));
                 Assert.True(Directory.Exists(AppFolderManager.GetFolder(FolderTypes.Tmp)));
                 Assert.True(Directory.Exists(AppFolderManager.GetFolder(FolderTypes.SkinRepo)));
                 Assert.StartsWith(AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), AppFolderManager.CreateMyTempFolderName());

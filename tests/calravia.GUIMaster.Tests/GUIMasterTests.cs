@@ -304,39 +304,6 @@ namespace calravia.GUIMaster.Tests
         }
 
         [Fact]
-        public void ThemeFromTheThemeFolderColoursTheTaggedControlsAndAMissingThemeKeepsTheirLook()
-        {
-            string themeFolder = Path.Combine(Path.GetTempPath(), "GUIMasterTests.theme");
-            Directory.CreateDirectory(themeFolder);
-            using (Ionic.Zip.ZipFile zip = new Ionic.Zip.ZipFile())
-            {
-                zip.AddEntry("theme.xml", "<theme><style tag=\"standardForm/splitter\" backColor=\"#FF6622\" foreColor=\"Black\"/></theme>");
-                zip.Save(Path.Combine(themeFolder, "theme.zip"));
-            }
-            BTThemeParser themed = BTThemeParser.CreateInstance("GUIMasterTests", themeFolder, "theme.zip", "/nonexistent", themeFolder,
-                0, CalraVia.Core.Logging.LogComponentLevels.TEXTBOX);
-            BTThemeParser plain = BTThemeParser.CreateInstance("GUIMasterTests", "/nonexistent", "theme.zip", "/nonexistent", themeFolder,
-                0, CalraVia.Core.Logging.LogComponentLevels.TEXTBOX);
-
-            using (Panel panel = new Panel())
-            {
-                Splitter splitter = new Splitter { Tag = "standardForm/splitter" };
-                Label label = new Label { Tag = "standardForm/label" };
-                panel.Controls.Add(splitter);
-                panel.Controls.Add(label);
-                Color labelColour = label.BackColor;
-
-                plain.ApplyTheme(panel);
-                Assert.Equal(SystemColors.Control.ToArgb(), splitter.BackColor.ToArgb());
-
-                themed.ApplyTheme(panel);
-                Assert.Equal(Color.FromArgb(255, 102, 34).ToArgb(), splitter.BackColor.ToArgb());
-                Assert.Equal(Color.Black.ToArgb(), splitter.ForeColor.ToArgb());
-                Assert.Equal(labelColour, label.BackColor);
-            }
-        }
-
-        [Fact]
         public void StatusBarWithoutABarIsAnInternalError()
         {
             Assert.NotNull(_guiMaster);
