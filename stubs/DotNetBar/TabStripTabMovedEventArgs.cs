@@ -6,12 +6,6 @@ namespace DevComponents.DotNetBar
 {
     public class TabStripTabMovedEventArgs : EventArgs
     {
-        public TabStripTabMovedEventArgs(int oldIndex, int newIndex)
-        {
-            OldIndex = oldIndex;
-            NewIndex = newIndex;
-        }
-
         public int OldIndex { get; private set; }
         public int NewIndex { get; private set; }
     }

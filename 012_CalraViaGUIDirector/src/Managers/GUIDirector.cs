@@ -76,7 +76,7 @@ namespace CalraVia.GUIDirector.Managers
         }
 
         /// <summary>
-        /// The sample application configures one device: the first of appParams/devices.
+        /// The device the start configures: the first of appParams/devices (change device goes on to the next).
         /// </summary>
         private static string FirstDeviceId
         {

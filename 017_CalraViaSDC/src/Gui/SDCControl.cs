@@ -72,22 +72,6 @@ namespace CalraVia.SDC.Gui
             ResumeLayout(false);
         }
 
-        internal void RaiseClosed()
-        {
-            if (Closed != null)
-            {
-                Closed(this, EventArgs.Empty);
-            }
-        }
-
-        internal void RaiseMinimized()
-        {
-            if (Minimized != null)
-            {
-                Minimized(this, EventArgs.Empty);
-            }
-        }
-
         #endregion
     }
 }

@@ -18,13 +18,8 @@ namespace CalraVia.Protocol.ProtocolManager.Model
         /// <summary>The device's FTP port (21 unless a setting says otherwise).</summary>
         public int FtpPort { get; set; }
 
-        public string CfgRestoreFolder { get; private set; }
         public string ExtraPassword { get; private set; }
-        public string ProjectPassword { get; private set; }
-        public bool CfgRestoreEnabled { get; private set; }
 
-        public string SubnetworkAddress { get; private set; }
-        public string SubnetworkNetMask { get; private set; }
         public string SubnetworkHostAddress { get; private set; }
 
         public string ConfPwd { get; private set; }
@@ -35,18 +30,6 @@ namespace CalraVia.Protocol.ProtocolManager.Model
         public string FtpPwdDownloadCfg { get; private set; }
         public string FtpUserUpdateFw { get; private set; }
         public string FtpPwdUpdateFw { get; private set; }
-        public string FtpUserConfRecovery { get; private set; }
-        public string FtpPwdConfRecovery { get; private set; }
-        public string FtpUserUpdateRecovery { get; private set; }
-        public string FtpPwdUpdateRecovery { get; private set; }
-
-        public int UsbSerialTransferResultTimeoutFactor { get; private set; }
-        public int UsbSerialDefaultReadTimeout { get; private set; }
-        public int UsbSerialTxDelay { get; private set; }
-        public int RetryDelayOnReboot { get; private set; }
-        public int RebootMinDelay { get; private set; }
-        public int SerialOpenPortRetry { get; private set; }
-        public int SerialOpenPortDelayOnRetry { get; private set; }
 
         public BTESUSingleDeviceInfo()
         {
@@ -56,16 +39,11 @@ namespace CalraVia.Protocol.ProtocolManager.Model
 
         public void SetCfgRestoreFiles(string cfgRestoreFolder, string extraPassword, string projectPassword, bool enabled)
         {
-            CfgRestoreFolder = cfgRestoreFolder;
             ExtraPassword = extraPassword;
-            ProjectPassword = projectPassword;
-            CfgRestoreEnabled = enabled;
         }
 
         public void SetRNDISData(string subnetworkAddress, string subnetworkNetMask, string subnetworkHostAddress)
         {
-            SubnetworkAddress = subnetworkAddress;
-            SubnetworkNetMask = subnetworkNetMask;
             SubnetworkHostAddress = subnetworkHostAddress;
         }
 
@@ -84,23 +62,13 @@ namespace CalraVia.Protocol.ProtocolManager.Model
             FtpPwdDownloadCfg = ftpPwdDownloadCfg;
             FtpUserUpdateFw = ftpUserUpdateFw;
             FtpPwdUpdateFw = ftpPwdUpdateFw;
-            FtpUserConfRecovery = ftpUserConfRecovery;
-            FtpPwdConfRecovery = ftpPwdConfRecovery;
-            FtpUserUpdateRecovery = ftpUserUpdateRecovery;
-            FtpPwdUpdateRecovery = ftpPwdUpdateRecovery;
         }
 
+        /// <summary>The tuning of the USB serial link: the network operations here do not use it.</summary>
         public void SetTuningParameters(int usbSerialTransferResultTimeoutFactor, int usbSerialDefaultReadTimeout,
             int usbSerialTxDelay, int retryDelayOnReboot, int rebootMinDelay,
             int serialOpenPortRetry, int serialOpenPortDelayOnRetry)
         {
-            UsbSerialTransferResultTimeoutFactor = usbSerialTransferResultTimeoutFactor;
-            UsbSerialDefaultReadTimeout = usbSerialDefaultReadTimeout;
-            UsbSerialTxDelay = usbSerialTxDelay;
-            RetryDelayOnReboot = retryDelayOnReboot;
-            RebootMinDelay = rebootMinDelay;
-            SerialOpenPortRetry = serialOpenPortRetry;
-            SerialOpenPortDelayOnRetry = serialOpenPortDelayOnRetry;
         }
     }
 }

@@ -50,22 +50,6 @@ namespace CalraVia.SDC.Gui.Navigation
             }
         }
 
-        /// <summary>
-        /// Captions of the tabs
-        /// </summary>
-        internal string[] PageNames
-        {
-            get
-            {
-                string[] names = new string[_tabs.TabCount];
-                for (int i = 0; i < names.Length; i++)
-                {
-                    names[i] = _tabs.TabPages[i].Text;
-                }
-                return names;
-            }
-        }
-
         #endregion
 
         #region Methods

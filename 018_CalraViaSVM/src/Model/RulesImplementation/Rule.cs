@@ -24,7 +24,6 @@ namespace CalraVia.SVM.Model.RulesImplementation
 
         #region var
 
-        protected readonly RuleType _ruleType;
         private readonly Severity _severity;
         private readonly string _messageKey;
 
@@ -34,7 +33,6 @@ namespace CalraVia.SVM.Model.RulesImplementation
 
         internal Rule(XmlNode node, RuleType ruleType)
         {
-            _ruleType = ruleType;
             _severity = RuleParser.ParseSeverity(node.Attributes[_severityAttribute].Value);
             _messageKey = node.Attributes[_messageAttribute].Value;
         }

@@ -16,12 +16,10 @@ namespace CalraVia.GalviVex.Gui.DynamicGrid.Managers
         internal event TabManagerEventHandler SelectedIndexChanged;
 
         private TabControl _tabs;
-        private readonly bool _canReorderTabs;
         private bool _silent;
 
         internal TabManager(bool canReorderTabs)
         {
-            _canReorderTabs = canReorderTabs;
             _tabs = new TabControl();
             _tabs.Height = 24;
             _tabs.SelectedIndexChanged += _tabs_SelectedIndexChanged;
@@ -58,18 +56,6 @@ namespace CalraVia.GalviVex.Gui.DynamicGrid.Managers
                 _tabs.TabPages.Add(new TabPage(page.Name));
             }
             _silent = false;
-        }
-
-        /// <summary>
-        /// Moves a page (when the tabs can be reordered) and reports it
-        /// </summary>
-        internal void MovePage(int oldIndex, int newIndex)
-        {
-            if (!_canReorderTabs || PageMoved == null)
-            {
-                return;
-            }
-            PageMoved(new TabStripTabMovedEventArgs(oldIndex, newIndex));
         }
 
         internal string GetNextPageName()
