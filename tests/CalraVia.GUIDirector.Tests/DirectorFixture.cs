@@ -7,6 +7,7 @@ using System.Runtime.ExceptionServices;
 using System.Threading;
 using System.Windows.Forms;
 using CalraVia.Core.Resources;
+using CalraVia.Core.Validation.ProjectsValidity;
 using CalraVia.GUI.PlantManager;
 using CalraVia.GUIDirector.DataFlow;
 using CalraVia.GUIDirector.Factories;
@@ -219,6 +220,33 @@ namespace CalraVia.GUIDirector.Tests
                     timer.Stop();
             };
             timer.Start();
+        }
+
+        /// <summary>Runs start and gives the validator's first result with errors.</summary>
+        internal ProjectValidity ValidationErrors(Action start)
+        {
+            CalraVia.SVM.SVM svm = Get<CalraVia.SVM.SVM>("_svm");
+            ProjectValidity result = null;
+            ManualResetEvent done = new ManualResetEvent(false);
+            CalraVia.SVM.ValidatyItemReadyEventHandler handler = v =>
+            {
+                if (v.GetErrors().Any())
+                {
+                    result = v;
+                    done.Set();
+                }
+            };
+            svm.ValidatyItemReady += handler;
+            try
+            {
+                start();
+                Assert.True(done.WaitOne(10000));
+            }
+            finally
+            {
+                svm.ValidatyItemReady -= handler;
+            }
+            return result;
         }
 
         private static object Member(object target, string name)

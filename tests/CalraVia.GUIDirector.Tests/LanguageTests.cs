@@ -1,9 +1,7 @@
 using System.Collections.Generic;
 using System.Linq;
-using System.Threading;
 using System.Windows.Forms;
 using System.Xml;
-using CalraVia.Core.Validation.ProjectsValidity;
 using CalraVia.GUIDirector.Localization;
 using CalraVia.GUIMasterCommon;
 using Xunit;
@@ -21,33 +19,6 @@ namespace CalraVia.GUIDirector.Tests
         public LanguageTests(DirectorFixture fixture)
         {
             _fixture = fixture;
-        }
-
-        /// <summary>The validator's first result with errors for the project.</summary>
-        private ProjectValidity Validate(XmlDocument project)
-        {
-            CalraVia.SVM.SVM svm = _fixture.Get<CalraVia.SVM.SVM>("_svm");
-            ProjectValidity result = null;
-            ManualResetEvent done = new ManualResetEvent(false);
-            CalraVia.SVM.ValidatyItemReadyEventHandler handler = v =>
-            {
-                if (v.GetErrors().Any())
-                {
-                    result = v;
-                    done.Set();
-                }
-            };
-            svm.ValidatyItemReady += handler;
-            try
-            {
-                svm.Validate(project);
-                Assert.True(done.WaitOne(10000));
-            }
-            finally
-            {
-                svm.ValidatyItemReady -= handler;
-            }
-            return result;
         }
 
         [Fact]
@@ -70,11 +41,12 @@ namespace CalraVia.GUIDirector.Tests
                 Assert.Equal("it", IniFileManager.GetLanguage());
                 Assert.Equal("Nuovo progetto", Localize.GetString("projectNotSaved"));
 
-                // the validator's messages: a fixed address without its IP address
+                // the validator's messages: a new project's fixed address without its IP address
+                _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
                 XmlDocument project = (XmlDocument)_fixture.Director.CurrentDevice.GetProjectXml().Clone();
                 XmlNode address = project.SelectSingleNode("configuratore/setup/ethernet/lan/addressip");
                 address.ParentNode.RemoveChild(address);
-                Assert.Contains("è necessario quando", Validate(project).GetErrors().Single().ItemValidityDescription);
+                Assert.Contains("è necessario quando", _fixture.ValidationErrors(() => _fixture.Get<CalraVia.SVM.SVM>("_svm").Validate(project)).GetErrors().Single().ItemValidityDescription);
             }
             finally
             {

@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using System.Linq;
-using System.Threading;
 using System.Windows.Forms;
 using System.Xml;
 using CalraVia.Core.ParametersManagement;
@@ -47,35 +46,15 @@ namespace CalraVia.GUIDirector.Tests
         {
             _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
             SDCManager sdc = _fixture.Get<SDCManager>("_sdc");
-            CalraVia.SVM.SVM svm = _fixture.Get<CalraVia.SVM.SVM>("_svm");
-            ProjectValidity result = null;
-            ManualResetEvent done = new ManualResetEvent(false);
-            CalraVia.SVM.ValidatyItemReadyEventHandler handler = v =>
-            {
-                // the new project's own validation may come first
-                if (v.GetErrors().Any())
-                {
-                    result = v;
-                    done.Set();
-                }
-            };
-            svm.ValidatyItemReady += handler;
-            try
-            {
-                // the panel's change: a fixed address without its IP address
-                XmlDocument project = (XmlDocument)_fixture.Director.CurrentDevice.GetProjectXml().Clone();
-                XmlNode address = project.SelectSingleNode("configuratore/setup/ethernet/lan/addressip");
-                address.ParentNode.RemoveChild(address);
-                _fixture.Ui(() => _fixture.Call("sdc_ProjectModified", sdc, 1, project));
 
-                Assert.True(done.WaitOne(10000));
-                // what the director's handler hands to the panels' thread
-                _fixture.Ui(() => { });
-            }
-            finally
-            {
-                svm.ValidatyItemReady -= handler;
-            }
+            // the panel's change: a fixed address without its IP address
+            XmlDocument project = (XmlDocument)_fixture.Director.CurrentDevice.GetProjectXml().Clone();
+            XmlNode address = project.SelectSingleNode("configuratore/setup/ethernet/lan/addressip");
+            address.ParentNode.RemoveChild(address);
+            // the new project's own validation may come first
+            ProjectValidity result = _fixture.ValidationErrors(() => _fixture.Ui(() => _fixture.Call("sdc_ProjectModified", sdc, 1, project)));
+            // what the director's handler hands to the panels' thread
+            _fixture.Ui(() => { });
 
             Assert.Null(_fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/ethernet/lan/addressip"));
             Assert.True(_fixture.Director.CurrentDevice.IsModified());
