@@ -1,13 +1,16 @@
 // Stand-in for a device on the network (the sample device MH200N) that answers the UPnP search:
-// it answers an SSDP M-SEARCH for its search target, sent to the address and port it listens on,
-// with LOCATION = its device description, served over HTTP; the description gives modelName,
+// it answers an SSDP M-SEARCH for its search target, sent to the address and port it listens on (a multicast
+// address, such as SSDP's 239.255.255.250, is joined as a group on the port of any address, shared with other
+// listeners), with LOCATION = its device description, served over HTTP; the description gives modelName,
 // friendlyName and macAddress, which CalraVia.GUI.UPNPSearcher.UPNPSearcherManager reads.
 using System;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading;
+using System.Xml;
 
 namespace UpnpDevice
 {
@@ -29,9 +32,14 @@ namespace UpnpDevice
         public UpnpDevice(string address, int port, string searchTarget, string modelName, string friendlyName, string macAddress)
         {
             IPAddress ip = IPAddress.Parse(address);
+            bool multicast = (ip.GetAddressBytes()[0] & 0xF0) == 0xE0;
             _searchTarget = searchTarget;
-            _ssdp = new UdpClient(new IPEndPoint(ip, port));
-            _http = new TcpListener(ip, 0);
+            _ssdp = new UdpClient();
+            _ssdp.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, true);
+            _ssdp.Client.Bind(new IPEndPoint(multicast ? IPAddress.Any : ip, port));
+            if (multicast)
+                _ssdp.JoinMulticastGroup(ip);
+            _http = new TcpListener(multicast ? IPAddress.Loopback : ip, 0);
             _http.Start();
             _description =
                 "<?xml version=\"1.0\"?>\r\n" +
@@ -123,10 +131,18 @@ namespace UpnpDevice
         }
 
         /// <summary>
-        /// UpnpDevice.exe address port searchTarget modelName friendlyName macAddress: answers until Enter.
+        /// UpnpDevice.exe (plantManager.xml | address port searchTarget) modelName friendlyName macAddress: answers until
+        /// Enter; the plant manager XML gives the address, port and search target of its searcher element.
         /// </summary>
         public static void Main(string[] args)
         {
+            if (File.Exists(args[0]))
+            {
+                XmlDocument plantManager = new XmlDocument();
+                plantManager.Load(args[0]);
+                XmlElement searcher = (XmlElement)plantManager.SelectSingleNode("plantManager/searcher");
+                args = new[] { searcher.GetAttribute("address"), searcher.GetAttribute("port"), searcher.GetAttribute("searchTarget") }.Concat(args.Skip(1)).ToArray();
+            }
             using (UpnpDevice device = new UpnpDevice(args[0], int.Parse(args[1]), args[2], args[3], args[4], args[5]))
             {
                 Console.WriteLine("Answering the UPnP search on {0}:{1}; Enter stops.", args[0], device.SsdpPort);

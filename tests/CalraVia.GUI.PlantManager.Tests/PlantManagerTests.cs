@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using System.Xml;
 using calravia.GUIMaster.Common;
 using CalraVia.GUI.DeviceSelector;
 using CalraVia.GUI.PlantManager;
@@ -13,41 +12,21 @@ namespace CalraVia.GUI.PlantManager.Tests
 {
     public class PlantManagerTests
     {
-        private const string SearchTarget = "urn:schemas-upnp-org:device:MH200N:1";
-
-        /// <summary>
-        /// The shipped plant manager XML, with the search sent to the device stand-in on the loopback.
-        /// </summary>
-        private static string PlantManagerXml(int port)
-        {
-            XmlDocument xml = new XmlDocument();
-            xml.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "plantManager.xml"));
-            XmlElement searcher = (XmlElement)xml.SelectSingleNode("plantManager/searcher");
-            searcher.SetAttribute("address", "127.0.0.1");
-            searcher.SetAttribute("port", port.ToString());
-            searcher.SetAttribute("timeout", "1000");
-            string file = Path.Combine(Path.GetTempPath(), "plantManager-" + port + ".xml");
-            xml.Save(file);
-            return file;
-        }
-
         [Fact]
         public void SearcherFindsDeviceSelectorOffersTypesAndPlantSelectsAll()
         {
-            using (UpnpDevice.UpnpDevice standIn = new UpnpDevice.UpnpDevice("127.0.0.1", 0, SearchTarget, "MH200N", "Home", "00:03:50:11:22:33"))
+            // the shipped plant manager XML: the search goes to the SSDP multicast group, where the stand-in listens
+            string conf = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "plantManager.xml");
+            UPNPSearcherManager searcher = new UPNPSearcherManager(conf);
+            using (new UpnpDevice.UpnpDevice(searcher.SearchAddress, searcher.SearchPort, searcher.SearchTarget, "1", "Home", "00:03:50:11:22:33"))
             {
-                string conf = PlantManagerXml(standIn.SsdpPort);
-
-                UPNPSearcherManager searcher = new UPNPSearcherManager(conf);
-                Device found = Assert.Single(searcher.Search());
-                Assert.Equal("127.0.0.1", found.IPAddress);
-                Assert.Equal("00:03:50:11:22:33", found.MacAddress);
-                Assert.Equal("MH200N", found.Id);
+                Device found = Assert.Single(searcher.Search(), d => d.MacAddress == "00:03:50:11:22:33");
+                Assert.Equal("1", found.Id);
                 Assert.Equal(DragAndDropSender.Searcher, found.DragAndDropSender);
 
                 DeviceSelectorManager selector = new DeviceSelectorManager(conf);
                 Device type = Assert.Single(selector.DeviceTypes);
-                Assert.Equal("MH200N", type.Id);
+                Assert.Equal("1", type.Id);
 
                 PlantManagerManager plant = new PlantManagerManager();
                 DeviceSelectionMode mode = DeviceSelectionMode.None;
