@@ -7,6 +7,7 @@ using System.Runtime.ExceptionServices;
 using System.Threading;
 using System.Windows.Forms;
 using CalraVia.Core.Resources;
+using CalraVia.GUI.DeviceSelector;
 using CalraVia.GUI.PlantManager;
 using CalraVia.GUIDirector.DataFlow;
 using CalraVia.GUIDirector.Factories;
@@ -133,6 +134,7 @@ namespace CalraVia.GUIDirector.Tests
             PlantManagerManager plantManager = new PlantManagerManager();
             Set("_plantManager", plantManager);
             plantManager.DeviceDropped += (DeviceDroppedEventHandler)Handler(typeof(DeviceDroppedEventHandler), "plantManager_DeviceDropped");
+            Set("_deviceSelector", new DeviceSelectorManager(Path.Combine(basePath, AppAttributes.PlantManagerXmlFileName)));
 
             Call("CreateProtocolManager");
 

@@ -80,6 +80,25 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Equal("Garden project", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
         }
 
+        [Fact]
+        public void AddDeviceMenu_AddsANewDeviceOfTheSelectorsType()
+        {
+            PlantDataFlowHelper dataFlow = _fixture.Get<PlantDataFlowHelper>("_dataFlow");
+            PlantManagerManager plantManager = _fixture.Get<PlantManagerManager>("_plantManager");
+
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_NewPlantRequested(this, null);
+                // the GUIMaster's menu raises AddDeviceRequested with no device
+                _fixture.Director.guiMaster_AddDeviceRequested(this, null);
+            });
+
+            Device added = Assert.Single(plantManager.Devices);
+            Assert.Equal("1", added.Id);
+            Assert.Equal(new[] { added.Guid }, dataFlow.GetDevices().Select(d => d.Guid).ToArray());
+            Assert.Equal("MH200N", ProjectName(dataFlow, added.Guid));
+        }
+
         private static Device NewDevice()
         {
             return new Device { Guid = Guid.NewGuid(), Id = "1", DeviceType = "MH200N" };

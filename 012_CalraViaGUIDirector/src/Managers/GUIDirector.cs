@@ -607,9 +607,7 @@ namespace CalraVia.GUIDirector.Managers
 
         internal void guiMaster_AddDeviceRequested(object sender, object param)
         {
-            Device device = param as Device;
-            if (device == null && _deviceSelector != null)
-                return;
+            Device device = (param as Device) ?? _deviceSelector.NewDevice(_deviceSelector.DeviceTypes[0]);
             _dataFlow.AddDevice(device, null, AddDeviceMode.AddDevice);
             if (_plantManager != null)
                 _plantManager.AddDevice(device);
