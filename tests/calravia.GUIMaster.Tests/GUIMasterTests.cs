@@ -14,6 +14,8 @@ using calravia.GUIMaster.GUIControls;
 using calravia.GUIMaster.Managers;
 using calravia.GUIMaster.Utilities;
 using CalraVia.Core.Exceptions;
+using CalraVia.GUI.PlantManager;
+using CalraVia.GUI.PlantManager.Model;
 using CalraVia.GUI.Template.v2;
 using CalraVia.GUIDirector.Factories;
 using CalraVia.GUIMasterCommon;
@@ -192,6 +194,27 @@ namespace calravia.GUIMaster.Tests
             AppHelper.AppMainForm.SetMenuItemVisibility(MenuItems.ProjectOperations | MenuItems.PlantManagerAndSearcher);
             Assert.True(Menu("menuPlant").Available);
             Assert.False(Menu("modBasServerMenu").Available);
+        }
+
+        [Fact]
+        public void PlantMenusFollowTheSelectionOfThePlantManager()
+        {
+            // the plant manager's selection handed to the GUIMaster as the director's CreateModules wires it
+            PlantManagerManager plantManager = new PlantManagerManager();
+            plantManager.DeviceSelectionChanged += mode => _guiMaster.EnablePlantMenu(mode);
+            plantManager.AddDevice(new Device { Guid = Guid.NewGuid() });
+            plantManager.AddDevice(new Device { Guid = Guid.NewGuid() });
+
+            plantManager.SelectAll(true);
+            Assert.True(Menu("menuRemoveDevices").Enabled);
+            Assert.False(Menu("menuConfigureDevice").Enabled);
+            plantManager.SelectAll(false);
+            Assert.False(Menu("menuRemoveDevices").Enabled);
+
+            // one device selected: every plant command, as the other tests find them
+            plantManager.Devices.RemoveAt(1);
+            plantManager.SelectAll(true);
+            Assert.True(Menu("menuRemoveDevices").Enabled && Menu("menuConfigureDevice").Enabled && Menu("menuExportDevice").Enabled);
         }
 
         [Fact]

@@ -112,6 +112,7 @@ namespace CalraVia.GUIDirector.Managers
                 _plantManager = new PlantManagerManager();
                 _deviceSelector = new DeviceSelectorManager(plantManagerXml);
                 _plantManager.DeviceDropped += plantManager_DeviceDropped;
+                _plantManager.DeviceSelectionChanged += mode => _guiMaster.EnablePlantMenu(mode);
             }
 
             _guiMaster = (calravia.GUIMaster.GUIMaster)new GUIMasterFactory().GetModule(GenericUtilities.ThemeParser, GenericUtilities.GetAppAttributes(), false, AppAttributes.ValidityManagerPresent, AppAttributes.ActiveMenuItems, _sdc, _validityManager, AppAttributes.VisualMode, AppAttributes.ImagePath, _upnpSearcher, _plantManager, _deviceSelector);
