@@ -8,6 +8,7 @@ using System.Threading;
 using System.Windows.Forms;
 using CalraVia.Core.Resources;
 using CalraVia.Core.Validation.ProjectsValidity;
+using CalraVia.GUI.DeviceSelector;
 using CalraVia.GUI.PlantManager;
 using CalraVia.GUIDirector.DataFlow;
 using CalraVia.GUIDirector.Factories;
@@ -134,6 +135,7 @@ namespace CalraVia.GUIDirector.Tests
             PlantManagerManager plantManager = new PlantManagerManager();
             Set("_plantManager", plantManager);
             plantManager.DeviceDropped += (DeviceDroppedEventHandler)Handler(typeof(DeviceDroppedEventHandler), "plantManager_DeviceDropped");
+            Set("_deviceSelector", new DeviceSelectorManager(Path.Combine(basePath, AppAttributes.PlantManagerXmlFileName)));
 
             Call("CreateProtocolManager");
 
