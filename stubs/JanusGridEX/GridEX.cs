@@ -361,7 +361,7 @@ namespace Janus.Windows.GridEX
 
         public string Text
         {
-            get { return Box != null ? Box.Text : null; }
+            get { return Box != null ? Box.Text : string.Empty; }
             set { if (Box != null) Box.Text = value; }
         }
 

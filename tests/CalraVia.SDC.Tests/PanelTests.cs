@@ -50,6 +50,9 @@ namespace CalraVia.SDC.Tests
         {
             using (Panel panel = new Panel())
             {
+                // the item page shown a second time, with its focused cell
+                panel.Click(panel.Node("Users"));
+                panel.Click(panel.Node("General"));
                 panel.Click(panel.Node("Users"));
                 panel.Button("btnAddItem").PerformClick();
                 Panel.Pump();
