@@ -133,10 +133,6 @@ namespace CalraVia.GUIDirector.DataFlow
             if (!File.Exists(projectExtra))
                 return false;
 
-            ClearExchangeFolder();
-            foreach (string extra in Directory.GetFiles(folder, "*" + extraExtension))
-                File.Copy(extra, Path.Combine(_exchangeFolder, Path.GetFileName(extra)), true);
-
             string tmpFolder = AppFolderManager.CreateMyTempFolderName();
             try
             {
@@ -147,10 +143,15 @@ namespace CalraVia.GUIDirector.DataFlow
 
                 XmlDocument project = new XmlDocument();
                 project.Load(projectXml);
+
+                // the project reads: only now its extras replace the kept ones
+                ClearExchangeFolder();
+                foreach (string extra in Directory.GetFiles(folder, "*" + extraExtension))
+                    File.Copy(extra, Path.Combine(_exchangeFolder, Path.GetFileName(extra)), true);
                 _projectXmlManager.SetProjectXml(project);
                 return true;
             }
-            catch (XmlException)
+            catch (Exception ex) when (ex is XmlException || ex is Ionic.Zip.ZipException)
             {
                 return false;
             }
