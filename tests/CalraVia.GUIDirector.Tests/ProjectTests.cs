@@ -82,6 +82,9 @@ namespace CalraVia.GUIDirector.Tests
 
             Assert.Equal("First", ProjectName(Device.GetProjectXml()));
             Assert.True(Device.IsSaved());
+            // the panel's items keep every column of the project
+            Assert.Equal("0", Device.GetProjectXml().SelectSingleNode("configuratore/dynamic_leaves/actuators/item/type").InnerText);
+            Assert.Equal("1", Device.GetProjectXml().SelectSingleNode("configuratore/dynamic_leaves/actuators/item/pul").InnerText);
         }
     }
 }
