@@ -1,10 +1,13 @@
+using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
 using System.Xml;
 using CalraVia.Core.ParametersManagement;
 using CalraVia.Core.Validation.ProjectsValidity;
+using CalraVia.GUIMasterCommon;
 using CalraVia.SDC;
 using Xunit;
 
@@ -84,7 +87,38 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Equal(System.Drawing.Color.Red, _fixture.Ui(() => Node(_fixture.Form, "Network").ForeColor));
             Assert.NotEqual(System.Drawing.Color.Red, _fixture.Ui(() => Node(_fixture.Form, "General").ForeColor));
         }
-    
+
+        [Fact]
+        public void AProjectInTheDevicesOwnShape_IsValidatedByTheDevicesRules()
+        {
+            // the default project as the device makes it (items without the panel's ids), its actuator twice
+            XmlDocument project = new XmlDocument();
+            project.Load(Path.Combine(DirectorFixture.Here, "devices", "MH200N", "default_project.xml"));
+            XmlNode actuators = project.SelectSingleNode("configuratore/dynamic_leaves/actuators");
+            actuators.AppendChild(actuators.FirstChild.CloneNode(true));
+            CalraVia.SVM.SVM svm = _fixture.Get<CalraVia.SVM.SVM>("_svm");
+            ProjectValidity result = null;
+            Exception error = null;
+            ManualResetEvent done = new ManualResetEvent(false);
+            CalraVia.SVM.ValidatyItemReadyEventHandler ready = v => { if (v.GetWarnings().Any()) { result = v; done.Set(); } };
+            ErrorCollectedEventHandler failed = (sender, ex) => { error = ex; done.Set(); };
+            svm.ValidatyItemReady += ready;
+            svm.ErrorCollected += failed;
+            try
+            {
+                svm.Validate(project);
+                Assert.True(done.WaitOne(10000));
+            }
+            finally
+            {
+                svm.ValidatyItemReady -= ready;
+                svm.ErrorCollected -= failed;
+            }
+
+            Assert.Null(error);
+            Assert.Contains("\"Kitchen light\" is used 2 times", result.GetWarnings().Single().ItemValidityDescription);
+        }
+
         private static GenericTreeItem Item(string id, string text, bool shown)
         {
             return new GenericTreeItem { LinkedItem = new GenericItem { Id = id }, Desc = text, IsChecked = shown };
