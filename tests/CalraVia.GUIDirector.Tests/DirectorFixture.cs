@@ -123,11 +123,13 @@ namespace CalraVia.GUIDirector.Tests
             CalraVia.SVM.SVM svm = (CalraVia.SVM.SVM)new SVMFactory().GetModule(basePath, device.SvmXmlFileName, rm, lang);
             Set("_svm", svm);
             svm.ValidatyItemReady += (CalraVia.SVM.ValidatyItemReadyEventHandler)Handler(typeof(CalraVia.SVM.ValidatyItemReadyEventHandler), "svm_ValidatyItemReady");
+            svm.ErrorCollected += (ErrorCollectedEventHandler)Handler(typeof(ErrorCollectedEventHandler), "module_ErrorCollected");
 
             SDCManager sdc = (SDCManager)new SDCFactory().GetModule(GenericUtilities.ThemeParser, AppAttributes.Brand, AppAttributes.SoftwareFriendlyName, basePath, AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), device.SdcXmlFileName ?? AppAttributes.SdcXmlFileName, rm, lang, false, LogManager.GetLogLevel(), LogManager.MyLogger);
             sdc.InitComponents();
             Set("_sdc", sdc);
             sdc.ProjectModified += (ProjectModifiedEventHandler)Handler(typeof(ProjectModifiedEventHandler), "sdc_ProjectModified");
+            sdc.ErrorCollected += (ErrorCollectedEventHandler)Handler(typeof(ErrorCollectedEventHandler), "module_ErrorCollected");
 
             // the plant manager as CreateModules makes it (its WPF panel is made on first use only)
             PlantManagerManager plantManager = new PlantManagerManager();

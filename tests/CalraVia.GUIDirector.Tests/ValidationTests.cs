@@ -119,6 +119,20 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Contains("\"Kitchen light\" is used 2 times", result.GetWarnings().Single().ItemValidityDescription);
         }
 
+        [Fact]
+        public void AValidationThatFails_ReachesTheUserAsAMessage()
+        {
+            List<string> message = null;
+            _fixture.Ui(() => { message = _fixture.AnswerNextMessage(DialogResult.OK); });
+
+            // a project the validator cannot read: its error, raised on the validator's thread
+            _fixture.Get<CalraVia.SVM.SVM>("_svm").Validate(null);
+
+            for (int i = 0; i < 100 && _fixture.Ui(() => message.Count) == 0; i++)
+                Thread.Sleep(100);
+            Assert.Contains(_fixture.Ui(() => message.ToList()), t => t.Contains("Unable to validate the project"));
+        }
+
         private static GenericTreeItem Item(string id, string text, bool shown)
         {
             return new GenericTreeItem { LinkedItem = new GenericItem { Id = id }, Desc = text, IsChecked = shown };

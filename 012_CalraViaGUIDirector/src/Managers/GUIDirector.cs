@@ -96,6 +96,7 @@ namespace CalraVia.GUIDirector.Managers
 
             _svm = (CalraVia.SVM.SVM)new SVMFactory().GetModule(_basePath, _deviceAttributes.SvmXmlFileName, rm, lang);
             _svm.ValidatyItemReady += svm_ValidatyItemReady;
+            _svm.ErrorCollected += module_ErrorCollected;
 
             if (AppAttributes.VisualMode == GuiMasterVisualMode.Sdc)
             {
@@ -103,6 +104,7 @@ namespace CalraVia.GUIDirector.Managers
                 _sdc.InitComponents();
                 _sdc.ProjectModified += sdc_ProjectModified;
                 _sdc.GetDataForControlEvent += sdc_GetDataForControlEvent;
+                _sdc.ErrorCollected += module_ErrorCollected;
             }
 
             if ((AppAttributes.ActiveMenuItems & MenuItems.PPManagerBar) == MenuItems.PPManagerBar && AppAttributes.PlantManagerXmlFileName != null)
@@ -195,6 +197,9 @@ namespace CalraVia.GUIDirector.Managers
 
         private void module_ErrorCollected(object sender, Exception exception)
         {
+            if (PostedToUiThread(new ErrorCollectedEventHandler(module_ErrorCollected), sender, exception))
+                return;
+
             LogManager.LogException(exception, "[GUIDirector]");
             MessageBox.Show(exception.Message, AppAttributes.SoftwareFriendlyName, MessageBoxButtons.OK, MessageBoxIcon.Error);
         }
@@ -288,15 +293,15 @@ namespace CalraVia.GUIDirector.Managers
         }
 
         /// <summary>
-        /// The SVM validates and monitoring reads on threads of their own: their results go to the panels on the
-        /// thread that made them. True when the handler has been posted there, to run again with arg.
+        /// The SVM validates and monitoring reads on threads of their own: their results and errors go to the panels on
+        /// the thread that made them. True when the handler has been posted there, to run again with args.
         /// </summary>
-        private bool PostedToUiThread(Delegate handler, object arg)
+        private bool PostedToUiThread(Delegate handler, params object[] args)
         {
             Control ui = (Control)Owner ?? (_sdc != null ? _sdc.Sdc : null);
             if (ui == null || !ui.InvokeRequired)
                 return false;
-            ui.BeginInvoke(handler, arg);
+            ui.BeginInvoke(handler, args);
             return true;
         }
 
