@@ -36,6 +36,7 @@ namespace CalraVia.GUIDirector.Tests
 
                 Assert.True(confirmed);
                 Assert.Contains(question, t => t.Contains("CalraVia_Configurator"));
+                Assert.Contains(question, t => t.Contains("change the language"));
                 Assert.Equal("it", AppAttributes.Language);
                 Assert.Equal("it", IniFileManager.GetLanguage());
                 Assert.Equal("Nuovo progetto", Localize.GetString("projectNotSaved"));

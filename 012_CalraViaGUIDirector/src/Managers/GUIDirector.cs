@@ -506,7 +506,7 @@ namespace CalraVia.GUIDirector.Managers
         {
             if (!AppAttributes.ChangeLanguageRequireUserConfirmation)
                 return true;
-            return MessageBox.Show(Localize.GetString("confirmMessage", CurrentDevice.IsSaved() ? string.Empty : Localize.GetString("projectNotSaved")), AppAttributes.SoftwareFriendlyName, MessageBoxButtons.YesNo) == DialogResult.Yes;
+            return MessageBox.Show(Localize.GetString("confirmLanguageChange"), AppAttributes.SoftwareFriendlyName, MessageBoxButtons.YesNo) == DialogResult.Yes;
         }
 
         internal bool guiMaster_GUILanguageChanged(object sender, string languageCode)
