@@ -154,6 +154,10 @@ namespace CalraVia.GUIDirector.Tests
             _fixture.Ui(() => _fixture.Director.guiMaster_RemoveDeviceRequested(this, null));
             Assert.Empty(dataFlow.GetDevices());
             Assert.Empty(plantManager.Devices);
+
+            // no device is current: a new project makes one
+            _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
+            Assert.Equal("MH200N project", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
         }
     }
 }

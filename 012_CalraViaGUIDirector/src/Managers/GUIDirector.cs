@@ -69,10 +69,7 @@ namespace CalraVia.GUIDirector.Managers
 
             CreateModules();
             CreateProtocolManager();
-
-            Guid guid = Guid.NewGuid();
-            _dataFlow.CreateDeviceDataFlowHelper(guid, FirstDeviceId);
-            _dataFlow.SetCurrentGuid(guid);
+            CreateCurrentDevice(FirstDeviceId);
         }
 
         /// <summary>
@@ -224,8 +221,21 @@ namespace CalraVia.GUIDirector.Managers
             _svm.Validate(project);
         }
 
+        /// <summary>
+        /// A project of the device of appParams/devices with that id becomes the current one.
+        /// </summary>
+        private void CreateCurrentDevice(string id)
+        {
+            Guid guid = Guid.NewGuid();
+            _dataFlow.CreateDeviceDataFlowHelper(guid, id);
+            _dataFlow.SetCurrentGuid(guid);
+        }
+
         internal void guiMaster_NewProjectRequested(object sender, object param)
         {
+            // after a new or opened plant, or its last device removed, no device is current
+            if (CurrentDevice == null)
+                CreateCurrentDevice(_deviceAttributes.DeviceType.DeviceTypeId.ToString());
             CurrentDevice.TryOpenDefaultPrj(null);
             ShowProject();
         }
@@ -536,9 +546,7 @@ namespace CalraVia.GUIDirector.Managers
             string[] ids = GenericUtilities.PropertyParser.GetNodeChildrenAttributeValueList("appParams/devices", "id");
             string id = ids[(Array.IndexOf(ids, _deviceAttributes.DeviceType.DeviceTypeId.ToString()) + 1) % ids.Length];
             _deviceAttributes = AppAttributes.GetDeviceAttribute(id);
-            Guid guid = Guid.NewGuid();
-            _dataFlow.CreateDeviceDataFlowHelper(guid, id);
-            _dataFlow.SetCurrentGuid(guid);
+            CreateCurrentDevice(id);
             _protocolManager.Dispose();
             CreateProtocolManager();
             guiMaster_NewProjectRequested(sender, null);
