@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Windows.Forms;
 using System.Xml;
 using CalraVia.Core.Utils;
 using CalraVia.GUI.PlantManager;
@@ -116,6 +117,16 @@ namespace CalraVia.GUIDirector.Tests
 
             Assert.Equal(new[] { hall.Guid }, dataFlow.GetDevices().Select(d => d.Guid).ToArray());
             Assert.Equal(new[] { hall.Guid }, plantManager.Devices.Select(d => d.Guid).ToArray());
+
+            // its export asks about the device's project, which has no file of its own
+            List<string> question = null;
+            _fixture.Ui(() =>
+            {
+                plantManager.SelectAll(true);
+                question = _fixture.AnswerNextMessage(DialogResult.No);
+                _fixture.Director.guiMaster_ExportDeviceRequested(this, new List<bool> { true, false });
+            });
+            Assert.Contains(question, t => t.Contains("save the changes to New project?"));
         }
 
         [Fact]

@@ -64,6 +64,8 @@ namespace CalraVia.GUIDirector.DataFlow
             _deviceAttributes = deviceAttributes;
             _exchangeFolder = Path.Combine(plantDataFolder, guid.ToString());
             BTUtil.CreateFolder(_exchangeFolder);
+            // no file of its own until one is opened or saved (a device opened from a plant has none)
+            _fileName = Localize.GetString("projectNotSaved");
 
             // ProjectXmlManager raises its events without a guid: they go on with this device's guid
             _projectXmlManager = new ProjectXmlManager(deviceAttributes);
