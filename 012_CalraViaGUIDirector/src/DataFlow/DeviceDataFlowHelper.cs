@@ -64,6 +64,8 @@ namespace CalraVia.GUIDirector.DataFlow
             _deviceAttributes = deviceAttributes;
             _exchangeFolder = Path.Combine(plantDataFolder, guid.ToString());
             BTUtil.CreateFolder(_exchangeFolder);
+            // no file of its own until one is opened or saved (a device opened from a plant has none)
+            _fileName = Localize.GetString("projectNotSaved");
 
             // ProjectXmlManager raises its events without a guid: they go on with this device's guid
             _projectXmlManager = new ProjectXmlManager(deviceAttributes);
@@ -133,10 +135,6 @@ namespace CalraVia.GUIDirector.DataFlow
             if (!File.Exists(projectExtra))
                 return false;
 
-            ClearExchangeFolder();
-            foreach (string extra in Directory.GetFiles(folder, "*" + extraExtension))
-                File.Copy(extra, Path.Combine(_exchangeFolder, Path.GetFileName(extra)), true);
-
             string tmpFolder = AppFolderManager.CreateMyTempFolderName();
             try
             {
@@ -147,10 +145,15 @@ namespace CalraVia.GUIDirector.DataFlow
 
                 XmlDocument project = new XmlDocument();
                 project.Load(projectXml);
+
+                // the project reads: only now its extras replace the kept ones
+                ClearExchangeFolder();
+                foreach (string extra in Directory.GetFiles(folder, "*" + extraExtension))
+                    File.Copy(extra, Path.Combine(_exchangeFolder, Path.GetFileName(extra)), true);
                 _projectXmlManager.SetProjectXml(project);
                 return true;
             }
-            catch (XmlException)
+            catch (Exception ex) when (ex is XmlException || ex is Ionic.Zip.ZipException)
             {
                 return false;
             }

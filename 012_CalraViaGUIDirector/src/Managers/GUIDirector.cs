@@ -69,10 +69,7 @@ namespace CalraVia.GUIDirector.Managers
 
             CreateModules();
             CreateProtocolManager();
-
-            Guid guid = Guid.NewGuid();
-            _dataFlow.CreateDeviceDataFlowHelper(guid, FirstDeviceId);
-            _dataFlow.SetCurrentGuid(guid);
+            CreateCurrentDevice(FirstDeviceId);
         }
 
         /// <summary>
@@ -96,6 +93,7 @@ namespace CalraVia.GUIDirector.Managers
 
             _svm = (CalraVia.SVM.SVM)new SVMFactory().GetModule(_basePath, _deviceAttributes.SvmXmlFileName, rm, lang);
             _svm.ValidatyItemReady += svm_ValidatyItemReady;
+            _svm.ErrorCollected += module_ErrorCollected;
 
             if (AppAttributes.VisualMode == GuiMasterVisualMode.Sdc)
             {
@@ -103,6 +101,7 @@ namespace CalraVia.GUIDirector.Managers
                 _sdc.InitComponents();
                 _sdc.ProjectModified += sdc_ProjectModified;
                 _sdc.GetDataForControlEvent += sdc_GetDataForControlEvent;
+                _sdc.ErrorCollected += module_ErrorCollected;
             }
 
             if ((AppAttributes.ActiveMenuItems & MenuItems.PPManagerBar) == MenuItems.PPManagerBar && AppAttributes.PlantManagerXmlFileName != null)
@@ -196,6 +195,9 @@ namespace CalraVia.GUIDirector.Managers
 
         private void module_ErrorCollected(object sender, Exception exception)
         {
+            if (PostedToUiThread(new ErrorCollectedEventHandler(module_ErrorCollected), sender, exception))
+                return;
+
             LogManager.LogException(exception, "[GUIDirector]");
             MessageBox.Show(exception.Message, AppAttributes.SoftwareFriendlyName, MessageBoxButtons.OK, MessageBoxIcon.Error);
         }
@@ -220,8 +222,21 @@ namespace CalraVia.GUIDirector.Managers
             _svm.Validate(project);
         }
 
+        /// <summary>
+        /// A project of the device of appParams/devices with that id becomes the current one.
+        /// </summary>
+        private void CreateCurrentDevice(string id)
+        {
+            Guid guid = Guid.NewGuid();
+            _dataFlow.CreateDeviceDataFlowHelper(guid, id);
+            _dataFlow.SetCurrentGuid(guid);
+        }
+
         internal void guiMaster_NewProjectRequested(object sender, object param)
         {
+            // after a new or opened plant, or its last device removed, no device is current
+            if (CurrentDevice == null)
+                CreateCurrentDevice(_deviceAttributes.DeviceType.DeviceTypeId.ToString());
             CurrentDevice.TryOpenDefaultPrj(null);
             ShowProject();
         }
@@ -289,15 +304,15 @@ namespace CalraVia.GUIDirector.Managers
         }
 
         /// <summary>
-        /// The SVM validates and monitoring reads on threads of their own: their results go to the panels on the
-        /// thread that made them. True when the handler has been posted there, to run again with arg.
+        /// The SVM validates and monitoring reads on threads of their own: their results and errors go to the panels on
+        /// the thread that made them. True when the handler has been posted there, to run again with args.
         /// </summary>
-        private bool PostedToUiThread(Delegate handler, object arg)
+        private bool PostedToUiThread(Delegate handler, params object[] args)
         {
             Control ui = (Control)Owner ?? (_sdc != null ? _sdc.Sdc : null);
             if (ui == null || !ui.InvokeRequired)
                 return false;
-            ui.BeginInvoke(handler, arg);
+            ui.BeginInvoke(handler, args);
             return true;
         }
 
@@ -502,7 +517,7 @@ namespace CalraVia.GUIDirector.Managers
         {
             if (!AppAttributes.ChangeLanguageRequireUserConfirmation)
                 return true;
-            return MessageBox.Show(Localize.GetString("confirmMessage", CurrentDevice.IsSaved() ? string.Empty : Localize.GetString("projectNotSaved")), AppAttributes.SoftwareFriendlyName, MessageBoxButtons.YesNo) == DialogResult.Yes;
+            return MessageBox.Show(Localize.GetString("confirmLanguageChange"), AppAttributes.SoftwareFriendlyName, MessageBoxButtons.YesNo) == DialogResult.Yes;
         }
 
         internal bool guiMaster_GUILanguageChanged(object sender, string languageCode)
@@ -532,9 +547,7 @@ namespace CalraVia.GUIDirector.Managers
             string[] ids = GenericUtilities.PropertyParser.GetNodeChildrenAttributeValueList("appParams/devices", "id");
             string id = ids[(Array.IndexOf(ids, _deviceAttributes.DeviceType.DeviceTypeId.ToString()) + 1) % ids.Length];
             _deviceAttributes = AppAttributes.GetDeviceAttribute(id);
-            Guid guid = Guid.NewGuid();
-            _dataFlow.CreateDeviceDataFlowHelper(guid, id);
-            _dataFlow.SetCurrentGuid(guid);
+            CreateCurrentDevice(id);
             _protocolManager.Dispose();
             CreateProtocolManager();
             guiMaster_NewProjectRequested(sender, null);
