@@ -226,15 +226,15 @@ namespace CalraVia.GUIDirector.Tests
             timer.Start();
         }
 
-        /// <summary>Runs start and gives the validator's first result with errors.</summary>
-        internal ProjectValidity ValidationErrors(Action start)
+        /// <summary>Runs start and gives the validator's first result that has what is wanted.</summary>
+        internal ProjectValidity Validated(Action start, Func<ProjectValidity, bool> wanted)
         {
             CalraVia.SVM.SVM svm = Get<CalraVia.SVM.SVM>("_svm");
             ProjectValidity result = null;
             ManualResetEvent done = new ManualResetEvent(false);
             CalraVia.SVM.ValidatyItemReadyEventHandler handler = v =>
             {
-                if (v.GetErrors().Any())
+                if (wanted(v))
                 {
                     result = v;
                     done.Set();

@@ -2,6 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml;
+using CalraVia.Core.Validation.ProjectsValidity;
 using CalraVia.GUIDirector.Localization;
 using CalraVia.GUIMasterCommon;
 using Xunit;
@@ -47,7 +48,9 @@ namespace CalraVia.GUIDirector.Tests
                 XmlDocument project = (XmlDocument)_fixture.Director.CurrentDevice.GetProjectXml().Clone();
                 XmlNode address = project.SelectSingleNode("configuratore/setup/ethernet/lan/addressip");
                 address.ParentNode.RemoveChild(address);
-                Assert.Contains("è necessario quando", _fixture.ValidationErrors(() => _fixture.Get<CalraVia.SVM.SVM>("_svm").Validate(project)).GetErrors().Single().ItemValidityDescription);
+                CalraVia.SVM.SVM svm = _fixture.Get<CalraVia.SVM.SVM>("_svm");
+                ProjectValidity result = _fixture.Validated(() => svm.Validate(project), v => v.GetErrors().Any());
+                Assert.Contains("è necessario quando", result.GetErrors().Single().ItemValidityDescription);
             }
             finally
             {

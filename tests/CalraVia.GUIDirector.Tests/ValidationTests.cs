@@ -1,12 +1,11 @@
-using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Threading;
 using System.Windows.Forms;
 using System.Xml;
 using CalraVia.Core.ParametersManagement;
 using CalraVia.Core.Validation.ProjectsValidity;
-using CalraVia.GUIMasterCommon;
 using CalraVia.SDC;
 using Xunit;
 
@@ -55,7 +54,7 @@ namespace CalraVia.GUIDirector.Tests
             XmlNode address = project.SelectSingleNode("configuratore/setup/ethernet/lan/addressip");
             address.ParentNode.RemoveChild(address);
             // the new project's own validation may come first
-            ProjectValidity result = _fixture.ValidationErrors(() => _fixture.Ui(() => _fixture.Call("sdc_ProjectModified", sdc, 1, project)));
+            ProjectValidity result = _fixture.Validated(() => _fixture.Ui(() => _fixture.Call("sdc_ProjectModified", sdc, 1, project)), v => v.GetErrors().Any());
             // what the director's handler hands to the panels' thread
             _fixture.Ui(() => { });
 
@@ -76,25 +75,9 @@ namespace CalraVia.GUIDirector.Tests
             XmlNode actuators = project.SelectSingleNode("configuratore/dynamic_leaves/actuators");
             actuators.AppendChild(actuators.FirstChild.CloneNode(true));
             CalraVia.SVM.SVM svm = _fixture.Get<CalraVia.SVM.SVM>("_svm");
-            ProjectValidity result = null;
-            Exception error = null;
-            ManualResetEvent done = new ManualResetEvent(false);
-            CalraVia.SVM.ValidatyItemReadyEventHandler ready = v => { if (v.GetWarnings().Any()) { result = v; done.Set(); } };
-            ErrorCollectedEventHandler failed = (sender, ex) => { error = ex; done.Set(); };
-            svm.ValidatyItemReady += ready;
-            svm.ErrorCollected += failed;
-            try
-            {
-                svm.Validate(project);
-                Assert.True(done.WaitOne(10000));
-            }
-            finally
-            {
-                svm.ValidatyItemReady -= ready;
-                svm.ErrorCollected -= failed;
-            }
 
-            Assert.Null(error);
+            ProjectValidity result = _fixture.Validated(() => svm.Validate(project), v => v.GetWarnings().Any());
+
             Assert.Contains("\"Kitchen light\" is used 2 times", result.GetWarnings().Single().ItemValidityDescription);
         }
 
