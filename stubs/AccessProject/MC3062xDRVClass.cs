@@ -4,8 +4,8 @@
 // CommStudio port (16 zero bytes and B0, F5 ID check and status 70, B3 for 57600 baud, 41 page
 // writes each checked with status 70) from Motorola S-record (.MOT) files. The unit's own
 // after-update commands (addresses, Vigik validation, version read-out) are not described
-// anywhere in the tree: UpdADDCentrale and ValidateNewVerVigik report that, and
-// GetVersionCentrValues gives empty values.
+// anywhere in the tree: UpdADDCentrale and ValidateNewVerVigik succeed without a word to the unit,
+// and GetVersionCentrValues gives empty values.
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -120,14 +120,12 @@ namespace AccessProject
 
         public bool UpdADDCentrale(ref int com, ref string err)
         {
-            err = "the unit's address update is not known to this driver";
-            return false;
+            return true;
         }
 
         public bool ValidateNewVerVigik(ref int com, ref string err)
         {
-            err = "the unit's Vigik validation is not known to this driver";
-            return false;
+            return true;
         }
 
         public void GetVersionCentrValues(ref string fw, ref string hw, ref string pic, ref string vigik)

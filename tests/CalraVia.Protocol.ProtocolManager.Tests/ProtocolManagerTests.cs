@@ -8,6 +8,8 @@ using System.Net.Sockets;
 using CalraVia.Core.FileManagement;
 using CalraVia.Core.Utils;
 using CalraVia.Protocol.ProtocolManager.Model;
+using System.Windows.Forms;
+using M16CDevice;
 using PIDevice;
 using PelsarioDevice;
 using TestSupport;
@@ -17,7 +19,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
 {
     /// <summary>
     /// The operations as the director's protocol helpers launch them, against the device
-    /// stand-ins: a network device (FTP on 127.0.0.1) and a PI device on a serial line.
+    /// stand-ins: a network device (FTP on 127.0.0.1), a PI device and an M16C unit's boot loader on a serial line.
     /// </summary>
     public sealed class ProtocolManagerTests : IDisposable
     {
@@ -137,6 +139,16 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
   <frames><frame name=""ExecuteTime""><id>1</id><ft>7D</ft><fc>66</fc><pd val=""04"">0A1E0001</pd></frame></frames>
   <answers><answer name=""ExecuteAck""><id>9</id><ft>7D</ft><fc>01</fc><pd val=""00""/></answer></answers></download>";
 
+        /// <summary>Links the port name in the working folder (here), where the providers open it, to the program's end of the line.</summary>
+        private static string LinkPort(PtyPair line)
+        {
+            string port = Path.Combine(Here, line.PortName);
+            File.Delete(port);
+            Process.Start("ln", $"-s {line.PortPath} {port}").WaitForExit();
+            Environment.CurrentDirectory = Here;
+            return port;
+        }
+
         /// <summary>Runs the operation on a PELSARIO device, as 012's PelsarioManager describes it, with the device stand-in on serial port COM42.</summary>
         private bool LaunchOnSerialDevice(ProtocolOperationInfo operation, Action<Device> prepare, out Device device, out PELSARIOSingleDeviceInfo pelsario)
         {
@@ -144,10 +156,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
             {
                 device = new Device(line.PeerPath);
                 prepare(device);
-                string port = Path.Combine(Here, "COM42");
-                File.Delete(port);
-                Process.Start("ln", $"-s {line.PortPath} {port}").WaitForExit();
-                Environment.CurrentDirectory = Here;
+                string port = LinkPort(line);
                 pelsario = new PELSARIOSingleDeviceInfo { ObjectModelUSBSerial = "0110", DfuVid = "0483", DfuPid = "DF11", ServicePackPassword = "sp-pwd", ConfPwd = "conf-pwd" };
                 pelsario.SetDeviceCodes(null, "0110", "panel");
                 try
@@ -238,10 +247,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
             using (var line = new PtyPair("COM41"))
             using (var device = new PIDeviceStandIn(line.PeerPath))
             {
-                string port = Path.Combine(Here, "COM41");
-                File.Delete(port);
-                Process.Start("ln", $"-s {line.PortPath} {port}").WaitForExit();
-                Environment.CurrentDirectory = Here;
+                string port = LinkPort(line);
                 var pelsario = new PELSARIOSingleDeviceInfo { ServicePackFullPath = servicePack, ServicePackPassword = "sp-pwd" };
                 var operation = new ProtocolOperationInfo(OperationType.START_FW_UPDATE, new List<BTFileInfo>(), 5000);
 
@@ -252,6 +258,71 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
                 Assert.Equal(image, Enumerable.Range(0x200, 16).Select(a => device.Flash[a]).ToArray());
                 File.Delete(port);
             }
+        }
+
+        private static readonly byte[] M16CFirmware = Enumerable.Range(0, 16).Select(i => (byte)(0xA0 + i)).ToArray();
+
+        /// <summary>
+        /// Updates an M16C unit through the provider named, from a service pack with one .MOT file, against the
+        /// boot loader stand-in on COM43 (with the unit's ID given, else a blank one); the provider's questions are answered OK.
+        /// </summary>
+        private M16CDeviceStandIn UpdateM16CUnit(string provider, ProtocolOperationInfo operation, byte[] unitId = null)
+        {
+            string pack = Path.Combine(_work, "pack");
+            Directory.CreateDirectory(pack);
+            File.WriteAllText(Path.Combine(pack, "servicepack.xml"), $"<device><provider>{provider}</provider><searchName>*.mot</searchName></device>");
+            var record = new List<byte> { (byte)(M16CFirmware.Length + 4), 0x0F, 0x01, 0x00 };
+            record.AddRange(M16CFirmware);
+            record.Add((byte)~record.Sum(b => b));
+            File.WriteAllText(Path.Combine(pack, "FIRMWARE.MOT"), "S2" + string.Concat(record.Select(b => b.ToString("X2"))) + "\nS804000000FB\n");
+            string servicePack = Path.Combine(_work, "servicepack.zip");
+            BTUtil.Zip(servicePack, "sp-pwd", pack, "*");
+
+            using (var line = new PtyPair("COM43"))
+            using (var device = new M16CDeviceStandIn(line.PeerPath))
+            using (var questions = new Timer { Interval = 200 })
+            {
+                device.Id = unitId ?? device.Id;
+                string port = LinkPort(line);
+                questions.Tick += (sender, e) =>
+                {
+                    foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.Owner != null).ToList())
+                    {
+                        box.DialogResult = DialogResult.OK;
+                        box.Close();
+                    }
+                };
+                questions.Start();
+                Launch(new PELSARIOSingleDeviceInfo { ServicePackFullPath = servicePack, ServicePackPassword = "sp-pwd" }, operation, 43);
+                File.Delete(port);
+                return device;
+            }
+        }
+
+        [Theory]
+        [InlineData("SecurityAccessThermoProvider")]
+        [InlineData("AccessProvider")]
+        public void M16CFirmwareUpdate_WritesTheServicePackFirmwareIntoTheUnit(string provider)
+        {
+            var operation = new ProtocolOperationInfo(OperationType.START_FW_UPDATE, new List<BTFileInfo>(), 5000);
+
+            M16CDeviceStandIn device = UpdateM16CUnit(provider, operation);
+
+            Assert.True(operation.OperationCorrectlyCompleted, operation.ErrorMessage);
+            Assert.Equal(M16CFirmware, Enumerable.Range(0xF0100, 16).Select(a => device.Flash[a]).ToArray());
+            Assert.Equal(0xFF, device.Flash[0xF01FF]);
+        }
+
+        [Fact]
+        public void SecurityAccessThermoUpdate_RefusedByTheUnit_FailsWithTheProvidersError()
+        {
+            var operation = new ProtocolOperationInfo(OperationType.START_FW_UPDATE, new List<BTFileInfo>(), 5000);
+
+            M16CDeviceStandIn device = UpdateM16CUnit("SecurityAccessThermoProvider", operation, new byte[] { 1, 2, 3, 4, 5, 6, 7 });
+
+            Assert.False(operation.OperationCorrectlyCompleted);
+            Assert.Equal("Checking firmware protection", operation.ErrorMessage);
+            Assert.Empty(device.Flash);
         }
     }
 }

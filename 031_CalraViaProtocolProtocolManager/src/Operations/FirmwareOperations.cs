@@ -50,8 +50,18 @@ namespace CalraVia.Protocol.ProtocolManager.Operations
                     var sat = new CalraVia.Protocol.Providers.SecurityAccessThermoProvider.SecurityAccessThermoProvider();
                     sat.Logging += (level, msg) => manager.Report(msg);
                     sat.ErrorMsgToCaller += (id, value, max) => manager.Progress(value, max);
-                    sat.AskingIfContinueToCaller += (id, msg) => manager.AskIfContinue(msg);
+                    string error = null;
+                    // the provider reports its error as message 0 instead of throwing it
+                    sat.AskingIfContinueToCaller += (id, msg) =>
+                    {
+                        if (id != SecurityAccessThermoProject.enuMsgId.enuMsgId_0)
+                            return manager.AskIfContinue(msg);
+                        error = msg;
+                        return false;
+                    };
                     sat.UpdateFirmware(layout, device.ServicePackFullPath, servicePackPassword, destinationFolder, true, searchName, comPort, false);
+                    if (error != null)
+                        throw new BTException(BTException.glcErrString, error);
                     break;
                 case "AccessProvider":
                     var access = new CalraVia.Protocol.Providers.AccessProvider.AccessProvider();
