@@ -8,7 +8,6 @@
 // - 41 + address (middle, high) + 256 bytes: the page written into Flash.
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.IO.Ports;
 using System.Linq;
 using System.Threading;
@@ -39,17 +38,7 @@ namespace M16CDevice
 
         private byte Next()
         {
-            while (!_stop)
-            {
-                try
-                {
-                    return (byte)_port.ReadByte();
-                }
-                catch (TimeoutException)
-                {
-                }
-            }
-            throw new EndOfStreamException();
+            return SerialDevice.DeviceLine.Next(_port, () => _stop);
         }
 
         private byte[] Next(int count)

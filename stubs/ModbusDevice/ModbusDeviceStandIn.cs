@@ -60,17 +60,7 @@ namespace ModbusDevice
 
         private byte Next()
         {
-            while (!_stop)
-            {
-                try
-                {
-                    return (byte)_port.ReadByte();
-                }
-                catch (TimeoutException)
-                {
-                }
-            }
-            throw new EndOfStreamException();
+            return SerialDevice.DeviceLine.Next(_port, () => _stop);
         }
 
         private void Read(List<byte> frame, int count)

@@ -8,7 +8,6 @@
 //   frame 0xA5 (ART 1, brand 1, firmware 1.0.0).
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.IO.Ports;
 using System.Threading;
 
@@ -39,17 +38,7 @@ namespace PIDevice
 
         private int Next()
         {
-            while (!_stop)
-            {
-                try
-                {
-                    return _port.ReadByte();
-                }
-                catch (TimeoutException)
-                {
-                }
-            }
-            throw new EndOfStreamException();
+            return SerialDevice.DeviceLine.Next(_port, () => _stop);
         }
 
         private void Run()
