@@ -1,9 +1,11 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Windows.Forms;
 using System.Xml;
 using CalraVia.Core.Utils;
 using CalraVia.GUIDirector.Managers;
@@ -38,15 +40,15 @@ namespace CalraVia.GUIDirector.Tests
             BTUtil.SafeDeleteDirectory(_work);
         }
 
-        /// <summary>Starts the device stand-in on a free port with the users of appParams.xml; the device the director works with answers there.</summary>
-        private void StartDevice()
+        /// <summary>Starts the device stand-in on a free port with the users given (else those of appParams.xml); the device the director works with answers there.</summary>
+        private void StartDevice(string users = "upl:upl-pwd dwn:dwn-pwd fw:fw-pwd")
         {
             TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();
             int port = ((IPEndPoint)listener.LocalEndpoint).Port;
             listener.Stop();
             _device = Process.Start(new ProcessStartInfo("/usr/bin/python3",
-                string.Format("{0} {1} {2} upl:upl-pwd dwn:dwn-pwd fw:fw-pwd", Path.Combine(DirectorFixture.Here, "btesu_device.py"), port, _deviceFolder))
+                string.Format("{0} {1} {2} {3}", Path.Combine(DirectorFixture.Here, "btesu_device.py"), port, _deviceFolder, users))
             { UseShellExecute = false, RedirectStandardOutput = true });
             Assert.Equal("ready", _device.StandardOutput.ReadLine());
 
@@ -127,20 +129,41 @@ namespace CalraVia.GUIDirector.Tests
             string servicePack = Path.Combine(_work, "MH200N_1.0.1.zip");
             BTUtil.Zip(servicePack, "sp-pwd", pack, "*.*");
             StartDevice();
-            // the service pack the user chose for the device
-            AppHelper.Mdev.DeviceInfos.First().ServicePackFullPath = servicePack;
 
-            try
+            // no plant device with a service pack: the user picks it
+            _fixture.Ui(() =>
             {
-                _fixture.Ui(() => _fixture.Director.guiMaster_UpdateFirmwareRequested(this, null));
-            }
-            finally
-            {
-                AppHelper.Mdev.DeviceInfos.First().ServicePackFullPath = null;
-            }
+                _fixture.AnswerFileDialogs(servicePack);
+                _fixture.Director.guiMaster_UpdateFirmwareRequested(this, null);
+            });
 
             Assert.True(_fixture.Director.LastDeviceInfo.Operations.All(o => o.OperationCorrectlyCompleted), _fixture.Director.LastDeviceInfo.Operations[0].ErrorMessage);
             Assert.Equal("firmware 1.0.1", File.ReadAllText(Path.Combine(_deviceFolder, "firmware.bin")));
+        }
+
+        [Fact]
+        public void FailedOperation_ShowsItsErrorToTheUser()
+        {
+            StartDevice("upl:other-pwd");
+            List<string> message = null;
+
+            _fixture.Ui(() =>
+            {
+                // the error box comes once the operation's progress dialog has closed
+                Timer progress = new Timer { Interval = 50 };
+                progress.Tick += (sender, e) =>
+                {
+                    Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f != _fixture.Form);
+                    if (dialog == null)
+                        return;
+                    progress.Stop();
+                    dialog.FormClosed += (s, a) => message = _fixture.AnswerNextMessage(DialogResult.OK);
+                };
+                progress.Start();
+                _fixture.Director.guiMaster_UploadRequested(this, null);
+            });
+
+            Assert.Contains(message, t => t.Contains("refused the login of upl"));
         }
     }
 }

@@ -342,14 +342,14 @@ namespace CalraVia.GUIDirector.Managers
         }
 
         /// <summary>
-        /// Runs one operation on the device of the project through the multi-device helper.
+        /// Runs one operation on the device of the project through the multi-device helper; a failure is shown to the user.
         /// </summary>
-        internal bool RunDeviceOperation(OperationType operationType, List<BTFileInfo> files, List<CalraVia.Protocol.ProtocolManager.Parameters.ExtraFileRule> rules)
+        internal bool RunDeviceOperation(OperationType operationType, List<BTFileInfo> files, List<CalraVia.Protocol.ProtocolManager.Parameters.ExtraFileRule> rules, string servicePackFullPath = null)
         {
             ProtocolHelperMultiConfigurator helper = ProtocolHelperMultiConfigurator.GetInstance();
             helper.ResetMultiDeviceInfo();
             SingleDeviceInfo template = AppHelper.Mdev.DeviceInfos.First();
-            SingleDeviceInfo device = ProtocolHelperMultiConfigurator.CreateSingleDeviceInfo(_deviceAttributes, CurrentDevice.GetGuid(), template.MacAddress, template.IpAddress, template.OpenPassword, template.ServicePackFullPath, operationType, files, rules);
+            SingleDeviceInfo device = ProtocolHelperMultiConfigurator.CreateSingleDeviceInfo(_deviceAttributes, CurrentDevice.GetGuid(), template.MacAddress, template.IpAddress, template.OpenPassword, servicePackFullPath, operationType, files, rules);
             BTESUSingleDeviceInfo btesu = device as BTESUSingleDeviceInfo;
             if (btesu != null)
             {
@@ -379,6 +379,8 @@ namespace CalraVia.GUIDirector.Managers
                     break;
             }
 
+            if (!result)
+                module_ErrorCollected(this, new CalraVia.Core.Exceptions.BTException(device.Operations.First(o => !o.OperationCorrectlyCompleted).ErrorMessage));
             return result;
         }
 
@@ -426,7 +428,19 @@ namespace CalraVia.GUIDirector.Managers
                 modbus.UpdateFirmware(modbus.GetProtocolManagerInstance(), Owner, out done, null, null);
                 return;
             }
-            RunDeviceOperation(OperationType.START_FW_UPDATE, new List<BTFileInfo>(), _deviceAttributes.ExtraFilesWithRules.GetRulesForFWUpdate());
+            // the plant device's service pack, else the one the user picks
+            PlantDevice plantDevice = _dataFlow.GetDevices().FirstOrDefault(d => d.Guid == CurrentDevice.GetGuid());
+            string servicePack = plantDevice != null ? plantDevice.ServicePack : null;
+            if (string.IsNullOrEmpty(servicePack))
+            {
+                using (OpenFileDialog dialog = new OpenFileDialog { Filter = Localize.GetString("servicePackFilter") })
+                {
+                    if (dialog.ShowDialog() != DialogResult.OK)
+                        return;
+                    servicePack = dialog.FileName;
+                }
+            }
+            RunDeviceOperation(OperationType.START_FW_UPDATE, new List<BTFileInfo>(), _deviceAttributes.ExtraFilesWithRules.GetRulesForFWUpdate(), servicePack);
         }
 
         internal void guiMaster_DeviceInfoRequested(object sender, object param)
