@@ -1,7 +1,12 @@
 // Stand-in for the COM interop assemblies OEditor40 and ODesigner40: the external scenario editors,
-// Windows programs reached through COM. They are not available here: creating an editor throws
-// NotSupportedException saying so. Only the members this program calls are declared.
+// Windows programs reached through COM, which are not rebuilt here. Only the members this program calls.
+// The scenario file (FileToOpen) is plain XML, <scenarios><scenario name="..." .../></scenarios>: Show()
+// saves an empty one where there is none (the user edits the scenarios in the real editor), MAKECSV
+// writes one CSV line per scenario, its attribute values separated by ';'.
 using System;
+using System.IO;
+using System.Linq;
+using System.Xml.Linq;
 
 namespace OEditor40
 {
@@ -32,19 +37,8 @@ namespace OEditor40
         ErrorExportFile = 4
     }
 
-    public class EditClass : EditorNotAvailable, Edit
+    public class EditClass : Edit
     {
-        public EditClass() : base("OEditor40") { }
-    }
-
-    /// <summary>Members of an editor that cannot be created: the constructor throws.</summary>
-    public abstract class EditorNotAvailable
-    {
-        protected EditorNotAvailable(string name)
-        {
-            throw new NotSupportedException(string.Format("The scenario editor {0} is a Windows program and is not available here.", name));
-        }
-
         public string FileToOpen { get; set; }
         public string ParentEXEname { get; set; }
         public bool TEXTID { get; set; }
@@ -56,9 +50,36 @@ namespace OEditor40
         public int KOGateway { get; set; }
         public int SysAddressGateway { get; set; }
         public bool EnabledBabelfish { get; set; }
+
         public void Reset() { }
-        public void Show() { }
-        public int MAKECSV(ref string osj, ref string csv) { return -1; }
+
+        /// <summary>The modal editor, edited and closed by the user: the scenario file is saved, empty when new.</summary>
+        public void Show()
+        {
+            if (File.Exists(FileToOpen))
+                return;
+            Directory.CreateDirectory(Path.GetDirectoryName(FileToOpen));
+            new XElement("scenarios").Save(FileToOpen);
+        }
+
+        /// <summary>The CSV of the scenario file osj (beside FileToOpen when it has no folder).</summary>
+        public int MAKECSV(ref string osj, ref string csv)
+        {
+            string file = Path.Combine(Path.GetDirectoryName(FileToOpen), osj);
+            if (!File.Exists(file))
+                return (int)MAKECVSERRORS.CollectionNotFound;
+
+            string[] lines = XElement.Load(file).Elements("scenario").Select(s => string.Join(";", s.Attributes().Select(a => a.Value))).ToArray();
+            try
+            {
+                File.WriteAllLines(csv, lines);
+            }
+            catch (Exception)
+            {
+                return (int)MAKECVSERRORS.ErrorExportFile;
+            }
+            return (int)MAKECVSERRORS.NoError;
+        }
     }
 }
 
@@ -68,8 +89,7 @@ namespace ODesigner40
     {
     }
 
-    public class EditClass : OEditor40.EditorNotAvailable, Edit
+    public class EditClass : OEditor40.EditClass, Edit
     {
-        public EditClass() : base("ODesigner40") { }
     }
 }

@@ -387,7 +387,8 @@ namespace CalraVia.GalviVex.Managers
 		{
 			if (lg_scenEd != null)
 			{
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(lg_scenEd);
+				if (System.Runtime.InteropServices.Marshal.IsComObject(lg_scenEd))
+					System.Runtime.InteropServices.Marshal.ReleaseComObject(lg_scenEd);
 				lg_scenEd = null;
 			}
 		}
@@ -396,7 +397,8 @@ namespace CalraVia.GalviVex.Managers
 		{
 			if (bt_scenEd != null)
 			{
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(bt_scenEd);
+				if (System.Runtime.InteropServices.Marshal.IsComObject(bt_scenEd))
+					System.Runtime.InteropServices.Marshal.ReleaseComObject(bt_scenEd);
 				bt_scenEd = null;
 			}
 		}
