@@ -149,17 +149,7 @@ namespace CalraVia.GUIDirector.Tests
 
             _fixture.Ui(() =>
             {
-                // the error box comes once the operation's progress dialog has closed
-                Timer progress = new Timer { Interval = 50 };
-                progress.Tick += (sender, e) =>
-                {
-                    Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f != _fixture.Form);
-                    if (dialog == null)
-                        return;
-                    progress.Stop();
-                    dialog.FormClosed += (s, a) => message = _fixture.AnswerNextMessage(DialogResult.OK);
-                };
-                progress.Start();
+                message = _fixture.AnswerNextMessage(DialogResult.OK);
                 _fixture.Director.guiMaster_UploadRequested(this, null);
             });
 

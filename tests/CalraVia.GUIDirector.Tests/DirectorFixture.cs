@@ -183,7 +183,8 @@ namespace CalraVia.GUIDirector.Tests
 
         /// <summary>
         /// Answers the next message box that the director's thread shows (MessageBox is modal) and keeps its texts.
-        /// Call it on the director's thread, before the call that shows the box (a file dialog is left to AnswerFileDialogs).
+        /// Call it on the director's thread, before the call that shows the box (other windows, such as file dialogs and
+        /// progress dialogs, are left alone).
         /// </summary>
         internal List<string> AnswerNextMessage(DialogResult answer)
         {
@@ -191,7 +192,7 @@ namespace CalraVia.GUIDirector.Tests
             System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 200 };
             timer.Tick += (sender, e) =>
             {
-                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f != Form && f.GetType().DeclaringType != typeof(CommonDialog)).ToList())
+                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().DeclaringType == typeof(MessageBox)).ToList())
                 {
                     timer.Stop();
                     texts.Add(box.Text);
