@@ -1,15 +1,13 @@
 using System;
 using System.Collections.Generic;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using System.Windows.Forms;
 using System.Xml;
 using CalraVia.Core.Utils;
 using CalraVia.GUIDirector.Managers;
 using CalraVia.Protocol.ProtocolManager.Model;
+using TestSupport;
 using Xunit;
 
 namespace CalraVia.GUIDirector.Tests
@@ -24,7 +22,7 @@ namespace CalraVia.GUIDirector.Tests
         private readonly DirectorFixture _fixture;
         private readonly string _work = Path.Combine(Path.GetTempPath(), "device-" + Guid.NewGuid().ToString("N"));
         private readonly string _deviceFolder;
-        private Process _device;
+        private FtpDevice _device;
 
         public DeviceTests(DirectorFixture fixture)
         {
@@ -35,26 +33,19 @@ namespace CalraVia.GUIDirector.Tests
 
         public void Dispose()
         {
-            if (_device != null && !_device.HasExited)
-                _device.Kill();
+            if (_device != null)
+                _device.Dispose();
             BTUtil.SafeDeleteDirectory(_work);
         }
 
         /// <summary>Starts the device stand-in on a free port with the users given (else those of appParams.xml); the device the director works with answers there.</summary>
         private void StartDevice(string users = "upl:upl-pwd dwn:dwn-pwd fw:fw-pwd")
         {
-            TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            _device = Process.Start(new ProcessStartInfo("/usr/bin/python3",
-                string.Format("{0} {1} {2} {3}", Path.Combine(DirectorFixture.Here, "btesu_device.py"), port, _deviceFolder, users))
-            { UseShellExecute = false, RedirectStandardOutput = true });
-            Assert.Equal("ready", _device.StandardOutput.ReadLine());
+            _device = new FtpDevice(_deviceFolder, users);
 
             BTESUSingleDeviceInfo device = (BTESUSingleDeviceInfo)AppHelper.Mdev.DeviceInfos.First();
             device.IpAddress = "127.0.0.1";
-            device.FtpPort = port;
+            device.FtpPort = _device.Port;
         }
 
         private static XmlDocument Conf(string confZip, string folder)

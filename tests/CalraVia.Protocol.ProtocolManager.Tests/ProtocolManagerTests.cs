@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using CalraVia.Core.FileManagement;
 using CalraVia.Core.Utils;
 using CalraVia.Protocol.ProtocolManager.Model;
@@ -27,7 +25,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
         private readonly string _work = Path.Combine(Path.GetTempPath(), "pm-" + Guid.NewGuid().ToString("N"));
         private readonly string _deviceFolder;
         private readonly string _tmp;
-        private Process _ftp;
+        private FtpDevice _ftp;
 
         public ProtocolManagerTests()
         {
@@ -39,22 +37,15 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
 
         public void Dispose()
         {
-            if (_ftp != null && !_ftp.HasExited)
-                _ftp.Kill();
+            if (_ftp != null)
+                _ftp.Dispose();
             BTUtil.SafeDeleteDirectory(_work);
         }
 
         private int StartNetworkDevice()
         {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            _ftp = Process.Start(new ProcessStartInfo("/usr/bin/python3",
-                $"{Path.Combine(Here, "btesu_device.py")} {port} {_deviceFolder} upl:upl-pwd dwn:dwn-pwd fw:fw-pwd")
-            { UseShellExecute = false, RedirectStandardOutput = true });
-            Assert.Equal("ready", _ftp.StandardOutput.ReadLine());
-            return port;
+            _ftp = new FtpDevice(_deviceFolder, "upl:upl-pwd dwn:dwn-pwd fw:fw-pwd");
+            return _ftp.Port;
         }
 
         private BTESUSingleDeviceInfo NetworkDevice(int port, string uploadPassword = "upl-pwd")
