@@ -43,14 +43,13 @@ namespace CalraVia.GUIDirector.Tests
                 Assert.Equal("it", IniFileManager.GetLanguage());
                 Assert.Equal("Nuovo progetto", Localize.GetString("projectNotSaved"));
 
-                // the validator's messages: a new project's fixed address without its IP address
+                // the validator's messages, naming the setting as before the change: a key object's address out of range
                 _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
                 XmlDocument project = (XmlDocument)_fixture.Director.CurrentDevice.GetProjectXml().Clone();
-                XmlNode address = project.SelectSingleNode("configuratore/setup/ethernet/lan/addressip");
-                address.ParentNode.RemoveChild(address);
+                project.SelectSingleNode("configuratore/setup/keyobjects/ko1/sysaddress").InnerText = "3199";
                 CalraVia.SVM.SVM svm = _fixture.Get<CalraVia.SVM.SVM>("_svm");
                 ProjectValidity result = _fixture.Validated(() => svm.Validate(project), v => v.GetErrors().Any());
-                Assert.Contains("è necessario quando", result.GetErrors().Single().ItemValidityDescription);
+                Assert.Equal("configuratore/setup/keyobjects/ko1/sysaddress vale 3199, deve stare tra 1 e 255", result.GetErrors().Single().ItemValidityDescription);
             }
             finally
             {

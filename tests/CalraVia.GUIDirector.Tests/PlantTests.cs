@@ -117,6 +117,9 @@ namespace CalraVia.GUIDirector.Tests
             PlantDataFlowHelper dataFlow = _fixture.Get<PlantDataFlowHelper>("_dataFlow");
             PlantManagerManager plantManager = _fixture.Get<PlantManagerManager>("_plantManager");
             Device hall = NewDevice();
+            // its service pack is not on this machine
+            hall.ServicePack = Path.Combine(_work, "gone.zip");
+            List<string> missing = null;
 
             _fixture.Ui(() =>
             {
@@ -131,9 +134,11 @@ namespace CalraVia.GUIDirector.Tests
             _fixture.Ui(() =>
             {
                 _fixture.AnswerFileDialogs(file);
+                missing = _fixture.AnswerNextMessage(DialogResult.OK);
                 _fixture.Director.guiMaster_OpenPlantRequested(this, null);
             });
 
+            Assert.Contains(missing, t => t.Contains("The service pack of the MH200N devices is not on this computer"));
             Assert.Equal(new[] { hall.Guid }, dataFlow.GetDevices().Select(d => d.Guid).ToArray());
             Assert.Equal(new[] { hall.Guid }, plantManager.Devices.Select(d => d.Guid).ToArray());
 
@@ -146,6 +151,44 @@ namespace CalraVia.GUIDirector.Tests
                 _fixture.Director.guiMaster_ExportDeviceRequested(this, new List<bool> { true, false });
             });
             Assert.Contains(question, t => t.Contains("save the changes to New project?"));
+        }
+
+        [Fact]
+        public void AfterNewPlant_AnEditOpenProjectAndSaveAsWorkOnAProject()
+        {
+            string opened = Path.Combine(_work, "opened.xtz");
+            string saved = Path.Combine(_work, "saved.xtz");
+            XmlDocument edited = null;
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_NewProjectRequested(this, null);
+                _fixture.Director.CurrentDevice.SetProjectName("Opened");
+                _fixture.AnswerFileDialogs(opened);
+                _fixture.Director.guiMaster_SaveProjectRequested(this, true);
+                edited = (XmlDocument)_fixture.Director.CurrentDevice.GetProjectXml().Clone();
+                edited.SelectSingleNode("configuratore/setup/projectName").InnerText = "Edited";
+
+                // the panel still shows a project: an edit typed in it
+                _fixture.Director.guiMaster_NewPlantRequested(this, null);
+                _fixture.Call("sdc_ProjectModified", _fixture.Get<CalraVia.SDC.SDCManager>("_sdc"), 1, edited);
+            });
+            Assert.Equal("Edited", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
+            Assert.True(_fixture.Director.CurrentDevice.IsModified());
+
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_NewPlantRequested(this, null);
+                _fixture.Director.guiMaster_OpenProjectRequested(this, opened);
+            });
+            Assert.Equal("Opened", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
+
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_NewPlantRequested(this, null);
+                _fixture.AnswerFileDialogs(saved);
+                _fixture.Director.guiMaster_SaveProjectRequested(this, true);
+            });
+            Assert.True(File.Exists(saved));
         }
 
         [Fact]

@@ -1,5 +1,4 @@
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -191,6 +190,7 @@ namespace CalraVia.GUIDirector.Managers
             _dataFlow.ProjectFileStatusChanged += (status, guid) => { if (_guiMaster != null) _guiMaster.SetProjectStatus(status); };
             _dataFlow.PlantFileNameChanged += fileName => { if (_guiMaster != null) _guiMaster.SetFileName(fileName); };
             _dataFlow.PlantFileStatusChanged += status => { if (_guiMaster != null) _guiMaster.SetProjectStatus(status); };
+            _dataFlow.DeviceServicePackMissing += deviceType => module_ErrorCollected(this, new CalraVia.Core.Exceptions.BTException(Localize.GetString("err.servicePackMissing", deviceType)));
         }
 
         private void module_ErrorCollected(object sender, Exception exception)
@@ -232,11 +232,28 @@ namespace CalraVia.GUIDirector.Managers
             _dataFlow.SetCurrentGuid(guid);
         }
 
-        internal void guiMaster_NewProjectRequested(object sender, object param)
+        /// <summary>
+        /// After a new or opened plant, or its last device removed, no device is current: a project of the device type
+        /// becomes the current one.
+        /// </summary>
+        private void CreateCurrentDeviceIfNone()
         {
-            // after a new or opened plant, or its last device removed, no device is current
             if (CurrentDevice == null)
                 CreateCurrentDevice(_deviceAttributes.DeviceType.DeviceTypeId.ToString());
+        }
+
+        /// <summary>
+        /// A project job with no current device works on a new project, as after New project.
+        /// </summary>
+        private void NewProjectIfNone()
+        {
+            if (CurrentDevice == null)
+                guiMaster_NewProjectRequested(this, null);
+        }
+
+        internal void guiMaster_NewProjectRequested(object sender, object param)
+        {
+            CreateCurrentDeviceIfNone();
             CurrentDevice.TryOpenDefaultPrj(null);
             ShowProject();
         }
@@ -254,6 +271,7 @@ namespace CalraVia.GUIDirector.Managers
                 }
             }
 
+            NewProjectIfNone();
             try
             {
                 CurrentDevice.TryOpenPrjFile(fileName, null);
@@ -270,6 +288,7 @@ namespace CalraVia.GUIDirector.Managers
         internal void guiMaster_SaveProjectRequested(object sender, object param)
         {
             bool cancel, no;
+            NewProjectIfNone();
             if (_sdc != null)
                 _sdc.ProjectSaving();
             _dataFlow.Save(_guiMaster != null ? _guiMaster.GetGuiMasterForm() : null, param is bool && (bool)param, out cancel, out no);
@@ -284,6 +303,7 @@ namespace CalraVia.GUIDirector.Managers
 
         private void sdc_ProjectModified(object sender, int componentId, XmlDocument projectXml)
         {
+            CreateCurrentDeviceIfNone();
             CurrentDevice.SetProjectXmlFromPanel(projectXml);
             CurrentDevice.SetModifiedProjectStatus();
             _svm.Validate(CurrentDevice.GetProjectXml());
@@ -324,6 +344,7 @@ namespace CalraVia.GUIDirector.Managers
 
         internal void guiMaster_ImportRequested(object sender, object param)
         {
+            NewProjectIfNone();
             BabelFishManagerMH200N manager = new BabelFishManagerMH200N(AppFolderManager.GetFolder(FolderTypes.Logs), LogManager.GetLogLevel(), AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), AppAttributes.Language, CurrentDevice.GetProjectXml(), _deviceAttributes.ProjectNamePath);
             try
             {
@@ -362,6 +383,7 @@ namespace CalraVia.GUIDirector.Managers
         /// </summary>
         internal bool RunDeviceOperation(OperationType operationType, List<BTFileInfo> files, List<CalraVia.Protocol.ProtocolManager.Parameters.ExtraFileRule> rules, string servicePackFullPath = null)
         {
+            NewProjectIfNone();
             ProtocolHelperMultiConfigurator helper = ProtocolHelperMultiConfigurator.GetInstance();
             helper.ResetMultiDeviceInfo();
             SingleDeviceInfo template = AppHelper.Mdev.DeviceInfos.First();
@@ -431,6 +453,7 @@ namespace CalraVia.GUIDirector.Managers
         internal void guiMaster_DownloadRequested(object sender, object param)
         {
             List<BTFileInfo> files;
+            NewProjectIfNone();
             BTEsuManager.CreateConfZip(CurrentDevice.GetBTFileInfoListForDownload(), _deviceAttributes, AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), out files);
             RunDeviceOperation(OperationType.START_DOWNLOAD, files, _deviceAttributes.ExtraFilesWithRules.GetRulesForDownload());
         }
@@ -445,6 +468,7 @@ namespace CalraVia.GUIDirector.Managers
                 return;
             }
             // the plant device's service pack, else the one the user picks
+            NewProjectIfNone();
             PlantDevice plantDevice = _dataFlow.GetDevices().FirstOrDefault(d => d.Guid == CurrentDevice.GetGuid());
             string servicePack = plantDevice != null ? plantDevice.ServicePack : null;
             if (string.IsNullOrEmpty(servicePack))
@@ -546,7 +570,7 @@ namespace CalraVia.GUIDirector.Managers
                 _sdc.ChangeLanguage(languageCode, rm);
             if (_validityManager != null)
                 _validityManager.ChangeLanguage(languageCode, rm);
-            _svm.ChangeLanguage(languageCode, rm, _sdc != null ? _sdc.GetLeafDescriptionMapping() : new Hashtable());
+            _svm.ChangeLanguage(languageCode, rm);
             _dataFlow.ChangeLanguage();
             if (AppAttributes.ChangeLanguageAction == OnChangeLanguageAction.ChangeDevice)
                 _dataFlow.SetDeviceLanguage(languageCode);
