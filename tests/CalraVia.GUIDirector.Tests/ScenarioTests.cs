@@ -5,15 +5,14 @@ using System.Drawing.Design;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
-using CalraVia.Core.Utils;
-using CalraVia.GUIMasterCommon;
 using Xunit;
 
 namespace CalraVia.GUIDirector.Tests
 {
     /// <summary>
-    /// The scenario parameter of the sample device through the director: the scenario editor opened from the parameter,
-    /// CSV export of the scenario file (the editor's stand-in), and CSV export before any scenario exists.
+    /// The scenario parameter of the sample device through the director: the scenario editor opened from the parameter
+    /// on a project, its scenarios kept in the project's file, CSV export of the scenario file (the editor's stand-in),
+    /// and CSV export before any scenario exists.
     /// </summary>
     [Collection("Director")]
     public class ScenarioTests : IDisposable
@@ -21,20 +20,23 @@ namespace CalraVia.GUIDirector.Tests
         private readonly DirectorFixture _fixture;
         // in a folder that stays: Mono's file dialog remembers the last one (see DirectorFixture)
         private readonly string _csv = Path.Combine(Path.GetTempPath(), "scenarios-" + Guid.NewGuid().ToString("N") + ".csv");
-
-        // the editor's file: the parameter's dir in the panel's working folder
-        private readonly string _scenarios = Path.Combine(AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), "scenarios");
+        private readonly string _project = Path.Combine(Path.GetTempPath(), "scenarios-" + Guid.NewGuid().ToString("N") + ".xtz");
 
         public ScenarioTests(DirectorFixture fixture)
         {
             _fixture = fixture;
-            BTUtil.SafeDeleteDirectory(_scenarios);
         }
 
         public void Dispose()
         {
-            BTUtil.SafeDeleteDirectory(_scenarios);
             File.Delete(_csv);
+            File.Delete(_project);
+        }
+
+        // the editor's file: the parameter's dir in the panel's working folder, the current project's own
+        private string ScenarioFile
+        {
+            get { return Path.Combine(_fixture.Director.CurrentDevice.WorkingFolder, "scenarios", "tiwebscript.osj"); }
         }
 
         private List<string> ExportCsv()
@@ -55,20 +57,9 @@ namespace CalraVia.GUIDirector.Tests
         }
 
         [Fact]
-        public void CsvExport_WritesTheCsvFromTheScenarioFile()
-        {
-            Directory.CreateDirectory(_scenarios);
-            File.WriteAllText(Path.Combine(_scenarios, "tiwebscript.osj"), "<scenarios><scenario name=\"Good night\" id=\"1\"/><scenario name=\"Away\" id=\"2\"/></scenarios>");
-
-            List<string> message = ExportCsv();
-
-            Assert.Contains(message, t => t.Contains("CSV file written"));
-            Assert.Equal(new[] { "Good night;1", "Away;2" }, File.ReadAllLines(_csv));
-        }
-
-        [Fact]
         public void CsvExportBeforeAnyScenario_SaysTheCollectionIsNotFound()
         {
+            _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
             List<string> message = ExportCsv();
 
             Assert.Contains(message, t => t.Contains("no scenario collection"));
@@ -76,7 +67,7 @@ namespace CalraVia.GUIDirector.Tests
         }
 
         [Fact]
-        public void ScenarioEditorOpenedFromItsParameter_LeavesItConfigured()
+        public void ScenarioEditorOpenedFromItsParameter_ItsScenariosAreKeptInTheProjectFile()
         {
             Func<GridItem> row = () =>
             {
@@ -98,7 +89,22 @@ namespace CalraVia.GUIDirector.Tests
             });
 
             Assert.Equal("Configured", _fixture.Ui(shown));
-            Assert.True(File.Exists(Path.Combine(_scenarios, "tiwebscript.osj")));
+            // the user's scenarios, as the editor saves them
+            File.WriteAllText(ScenarioFile, "<scenarios><scenario name=\"Good night\" id=\"1\"/><scenario name=\"Away\" id=\"2\"/></scenarios>");
+            _fixture.Ui(() =>
+            {
+                _fixture.AnswerFileDialogs(_project);
+                _fixture.Director.guiMaster_SaveProjectRequested(this, true);
+            });
+
+            _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
+            Assert.Equal("Not configured", _fixture.Ui(shown));
+
+            _fixture.Ui(() => _fixture.Director.guiMaster_OpenProjectRequested(this, _project));
+            Assert.Equal("Configured", _fixture.Ui(shown));
+            List<string> message = ExportCsv();
+            Assert.Contains(message, t => t.Contains("CSV file written"));
+            Assert.Equal(new[] { "Good night;1", "Away;2" }, File.ReadAllLines(_csv));
         }
 
         private static PropertyGrid FindGrid(Control parent)

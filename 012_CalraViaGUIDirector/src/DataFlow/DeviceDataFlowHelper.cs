@@ -18,6 +18,7 @@ namespace CalraVia.GUIDirector.DataFlow
     /// The project of one device: its XML (ProjectXmlManager), its file and status, and its extras
     /// (&lt;dir&gt;.xtz archives; the one of ExtraFilesWithRules.ProjectXmlDir holds project.xml) kept in
     /// the device's exchange folder &lt;plant data folder&gt;/&lt;guid&gt;. A project file is an archive of those extras.
+    /// The dirs of the project extras (ExtraFilesWithRules.ProjectExtras) are also there, unpacked, for the panel.
     /// </summary>
     internal class DeviceDataFlowHelper
     {
@@ -145,11 +146,20 @@ namespace CalraVia.GUIDirector.DataFlow
 
                 XmlDocument project = new XmlDocument();
                 project.Load(projectXml);
+                string dirs = Path.Combine(tmpFolder, "dirs");
+                foreach (ExtraItem item in _deviceAttributes.ExtraFilesWithRules.ProjectExtras)
+                {
+                    string extra = Path.Combine(folder, item.Dir + extraExtension);
+                    if (File.Exists(extra))
+                        ExtraFileManager.GetExtraContent(new BTFileInfo(extra, extraPassword), Path.Combine(dirs, item.Dir), extraPassword);
+                }
 
                 // the project reads: only now its extras replace the kept ones
                 ClearExchangeFolder();
                 foreach (string extra in Directory.GetFiles(folder, "*" + extraExtension))
                     File.Copy(extra, Path.Combine(_exchangeFolder, Path.GetFileName(extra)), true);
+                if (Directory.Exists(dirs))
+                    BTUtil.CopyFolder(dirs, _exchangeFolder);
                 _projectXmlManager.SetProjectXml(project);
                 return true;
             }
@@ -253,7 +263,16 @@ namespace CalraVia.GUIDirector.DataFlow
         #region Exchange folder
 
         /// <summary>
-        /// Writes the project XML as its extra (&lt;ProjectXmlDir&gt;.xtz) into the exchange folder.
+        /// The folder the panel works in: the project extras' dirs are in it.
+        /// </summary>
+        internal string WorkingFolder
+        {
+            get { return _exchangeFolder; }
+        }
+
+        /// <summary>
+        /// Writes the project XML as its extra (&lt;ProjectXmlDir&gt;.xtz), and each project extra's dir as &lt;dir&gt;.xtz,
+        /// into the exchange folder.
         /// </summary>
         internal void CreateProjectExtraInExchange()
         {
@@ -266,6 +285,14 @@ namespace CalraVia.GUIDirector.DataFlow
                 if (File.Exists(extra))
                     File.Delete(extra);
                 BTUtil.Zip(extra, extraPassword, tmpFolder, projectXmlFileName);
+                foreach (ExtraItem item in _deviceAttributes.ExtraFilesWithRules.ProjectExtras)
+                {
+                    string dir = Path.Combine(_exchangeFolder, item.Dir);
+                    if (!Directory.Exists(dir))
+                        continue;
+                    BTUtil.SafeDeleteFile(dir + extraExtension);
+                    BTUtil.Zip(dir + extraExtension, extraPassword, dir, "*");
+                }
             }
             finally
             {

@@ -218,7 +218,11 @@ namespace CalraVia.GUIDirector.Managers
         {
             XmlDocument project = CurrentDevice.GetProjectXml();
             if (_sdc != null)
+            {
+                // the panel works on the project's own extras (its scenarios)
+                _sdc.SetWorkingFolder(CurrentDevice.WorkingFolder);
                 _sdc.SetProjectXml(project, SetProjectXmlAction.New);
+            }
             _svm.Validate(project);
         }
 
@@ -354,6 +358,8 @@ namespace CalraVia.GUIDirector.Managers
                     CurrentDevice.SetProjectXmlFromPanel(CurrentDevice.GetProjectXml());
                     CurrentDevice.SetModifiedProjectStatus();
                     ShowProject();
+                    if (_sdc != null)
+                        _sdc.SetMhzFileName(param as string);
                     if (_sdc != null && manager.SysAddress61 != null)
                         _sdc.Set61KOSysAddress(manager.SysAddress61);
                 }
