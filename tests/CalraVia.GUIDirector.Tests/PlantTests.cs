@@ -224,13 +224,23 @@ namespace CalraVia.GUIDirector.Tests
             Assert.Equal("Garden", ProjectName(dataFlow, hall.Guid));
             Assert.Equal("Hall", ProjectName(dataFlow, garden.Guid));
 
-            _fixture.Ui(() => _fixture.Director.guiMaster_RemoveDeviceRequested(this, null));
+            // the configured one among them
+            _fixture.Ui(() =>
+            {
+                _fixture.Director.guiMaster_ConfigureDeviceRequested(this, hall);
+                _fixture.Director.guiMaster_RemoveDeviceRequested(this, null);
+            });
             Assert.Empty(dataFlow.GetDevices());
             Assert.Empty(plantManager.Devices);
 
-            // no device is current: a new project makes one
-            _fixture.Ui(() => _fixture.Director.guiMaster_NewProjectRequested(this, null));
-            Assert.Equal("MH200N project", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
+            // no device is current: Save as writes a new project
+            string saved = Path.Combine(_work, "after.xtz");
+            _fixture.Ui(() =>
+            {
+                _fixture.AnswerFileDialogs(saved);
+                _fixture.Director.guiMaster_SaveProjectRequested(this, true);
+            });
+            Assert.True(File.Exists(saved));
         }
     }
 }

@@ -611,6 +611,9 @@ namespace CalraVia.GUIDirector.DataFlow
             _plantFileManager.RemoveDevice(guid);
 
             DisposeDevice(guid, true);
+
+            if (IsGuidActive(guid))
+                ResetCurrentGuid();
         }
 
         private void DisposeDevice(Guid guid, bool removeFromDictionary)
