@@ -366,7 +366,10 @@ namespace CalraVia.GalviVex
 
         public void ExportCSV(string defaultPath)
         {
-            _editorScenarioManager.MakeCSV(defaultPath);
+            if (_editorScenarioManager != null)
+            {
+                _editorScenarioManager.MakeCSV(defaultPath);
+            }
         }
 
         private void _propertyGridManager_ErrorCollected(object sender, Exception exception)
@@ -688,11 +691,11 @@ namespace CalraVia.GalviVex
                 {
                     try
                     {
-                        if (_paramMgrInstance.IsHandleCreated)
+                        if (_paramMgrInstance != null && _paramMgrInstance.IsHandleCreated)
                         {
                             _paramMgrInstance.Invoke(cb, new object[] { prjValidityGroup });
-                            intentDone = true;
                         }
+                        intentDone = true;
                     }
                     catch (Exception)
                     { }
