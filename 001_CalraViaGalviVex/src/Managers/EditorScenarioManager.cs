@@ -197,6 +197,7 @@ namespace CalraVia.GalviVex.Managers
 			}
 			catch (Exception ex)
 			{
+				_isEditorScenarioRunning = false;
 				if (ex is BTException)
 					throw ex;
 				else
@@ -298,7 +299,7 @@ namespace CalraVia.GalviVex.Managers
 
 				CreateEditorScenario();
 
-				string osjFile				= _parameter.EditorScenario.FileToOpen;
+				string osjFile				= GetFileToOpen;
 
 				int result = -1;
 
