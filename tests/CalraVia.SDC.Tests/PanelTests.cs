@@ -71,6 +71,22 @@ namespace CalraVia.SDC.Tests
         }
 
         [Fact]
+        public void TypingInAnItemsCellWritesTheTextIntoTheProject()
+        {
+            using (Panel panel = new Panel())
+            {
+                panel.Click(panel.Node("Users"));
+                DataGridView rows = panel.Find<DataGridView>().First();
+                rows.CurrentCell = rows.Rows[0].Cells.Cast<DataGridViewCell>().First(c => "alice".Equals(c.FormattedValue));
+                rows.BeginEdit(true);
+                rows.EditingControl.Text = "Tom & Jerry";
+                rows.EndEdit();
+                Panel.Pump();
+                Assert.Equal("Tom & Jerry", panel.Project.SelectSingleNode("configurator/users/item/name").InnerText);
+            }
+        }
+
+        [Fact]
         public void ClickedNodesShowTheirPageAndValidationResultsColourAndSelect()
         {
             using (Panel panel = new Panel())

@@ -448,11 +448,11 @@ namespace CalraVia.GalviVex.Model
         {
             if (moveDown)
             {
-                var orderedList = (from id in idList orderby id descending select id);
+                idList = (from id in idList orderby GetEntity(id).Order descending select id).ToList<int>();
             }
             else
             {
-                var orderedList = (from id in idList orderby id ascending select id);
+                idList = (from id in idList orderby GetEntity(id).Order ascending select id).ToList<int>();
             }
 
             idList.ForEach((int id) =>
@@ -523,7 +523,7 @@ namespace CalraVia.GalviVex.Model
                 foreach(GridCellEntity e in ntt.Entities)
                 {                    
                     wr.WriteStartElement(e.Model.RelativeLeaf);
-                    wr.WriteRaw(e.Value);
+                    wr.WriteString(e.Value);
                     wr.WriteEndElement();
                 }
                 wr.WriteEndElement();

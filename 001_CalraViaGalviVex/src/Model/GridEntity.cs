@@ -61,7 +61,7 @@ namespace CalraVia.GalviVex.Model
 		{
 			foreach (GridCellEntity entity in Entities)
 			{
-				entity.Value = itemNode.SelectSingleNode(entity.Model.RelativeLeaf).InnerXml;
+				entity.Value = itemNode.SelectSingleNode(entity.Model.RelativeLeaf).InnerText;
 				entity.Id = Id.ToString();
 			}
 		}

@@ -1185,7 +1185,7 @@ namespace CalraVia.GalviVex.Parser
                     throw new BTException(Localize.GetString("err.DefaultValueNodeMandatoryForDynamicNodes",
                                                              strName));
                 else
-                    gridCellEntityModel.DefaultValue = defNode.InnerXml;
+                    gridCellEntityModel.DefaultValue = defNode.InnerText;
 
                 strName = "regExp";
 
