@@ -46,7 +46,7 @@ namespace CalraVia.GalviVex.Model
 
         public override string ToString()
         {
-            return Model.GetValueDescription();
+            return GetValueDescription();
         }
 
         internal string GetValueDescription()
