@@ -184,9 +184,9 @@ namespace CalraVia.GalviVex.Parser
                 XmlNodeList childNodes = dataSourceNode.SelectNodes(xmlChangeType);
                 if (childNodes != null)
                 {
-                    foreach (XmlNode childNode in childNodes)
+                    for (int i = childNodes.Count - 1; i >= 0; i--)
                     {
-                        dataSourceNode.RemoveChild(childNode);
+                        dataSourceNode.RemoveChild(childNodes[i]);
                     }
                 }
                 // Aggiunta di nuovi nodi
