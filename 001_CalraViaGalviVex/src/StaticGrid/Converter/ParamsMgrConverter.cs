@@ -91,7 +91,7 @@ namespace CalraVia.GalviVex.StaticGrid.Converter
                 case ModelEntityType.TagList:
                     foreach (ListItem li in par.List)
                     {
-                        if (value.ToString().Equals(li.Value.ToString()))
+                        if (value != null && value.ToString().Equals(li.Value.ToString()))
                         {
                             outValue = Localize.GetString(li.Tag);
                             break;
@@ -103,7 +103,7 @@ namespace CalraVia.GalviVex.StaticGrid.Converter
                 case ModelEntityType.NumericList:
                     foreach (ListItem li in par.List)
                     {
-                        if (value.ToString().Equals(li.Value.ToString()))
+                        if (value != null && value.ToString().Equals(li.Value.ToString()))
                         {
                             outValue = li.Text;
                             break;
