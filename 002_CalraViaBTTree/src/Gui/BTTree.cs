@@ -131,7 +131,7 @@ namespace CalraVia.BTTree.Gui
                 {
                     try
                     {
-                        System.Drawing.Font oldFont = node.NodeFont;
+                        System.Drawing.Font oldFont = node.NodeFont ?? treeView.Font;
                         node.NodeFont = new System.Drawing.Font(oldFont.FontFamily, oldFont.Size, fontStyle);
                     }
                     catch (System.Exception ex)
@@ -156,7 +156,7 @@ namespace CalraVia.BTTree.Gui
                 treeView.BeginUpdate();
                 foreach (CalraVia.BTTree.Model.BTTreeTreeNode node in nodeCollection)
                 {
-                    System.Drawing.Font oldFont = node.NodeFont;
+                    System.Drawing.Font oldFont = node.NodeFont ?? treeView.Font;
                     node.NodeFont = new System.Drawing.Font(oldFont.FontFamily, size, oldFont.Style);
                 }
                 treeView.EndUpdate();
@@ -164,6 +164,7 @@ namespace CalraVia.BTTree.Gui
             }
             catch (System.Exception ex)
             {
+                treeView.EndUpdate();
                 
             }
             return false;
