@@ -94,7 +94,7 @@ namespace CalraVia.BTTree.Model
             foreach (var child in childs)
             {
                 result.Add(child);
-                result.AddRange(GetAffectedNodes(child.Id, extendToChild));
+                result.AddRange(GetAffectedNodes(child.Id, extendToChild).Skip(1));
             }
             return result;
         }
@@ -110,7 +110,7 @@ namespace CalraVia.BTTree.Model
         {
             var query = 
                 from n in GetRowListOfNodes()
-                where n.FatherId.Equals(node.Id)
+                where System.String.Equals(n.FatherId, node.Id)
                 select n;
             return query.ToList();
         }
