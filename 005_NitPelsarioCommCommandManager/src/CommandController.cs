@@ -574,7 +574,7 @@ namespace Nit.Pelsario.Comm.CommandManager
                     break;
                 }
             }
-            if (!found)
+            if (!found && fc != null)
             {
                 string ftfc = ft.ToString();
                 for (int i = 0; i < fc.Length; i++)
