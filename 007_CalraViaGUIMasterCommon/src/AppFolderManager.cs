@@ -127,7 +127,7 @@ namespace CalraVia.GUIMasterCommon
         {
             try
             {
-                BTUtil.ClearFolder(_foldersDB[folder].Path, options);
+                BTUtil.ClearFolder(GetFolder(folder), options);
             }
             catch (Exception ex)
             {
