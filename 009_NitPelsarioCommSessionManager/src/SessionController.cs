@@ -141,6 +141,8 @@ namespace Nit.Pelsario.Comm.SessionManager
                                 string messageName = null;
                                 if (node.Attributes["name"] != null) messageName = node.Attributes["name"].Value;
 
+                                ft = 0;
+                                fc = null;
                                 pd = null;
                                 info = null;
                                 foreach(XmlNode item in node)
@@ -263,8 +265,6 @@ namespace Nit.Pelsario.Comm.SessionManager
         {
             try
             {
-                if (OnSessionResult != null)
-                    OnSessionResult(sessionResult);
                 sessionInExecution = false;
                 if (sessionObjInExecution != null)
                 {
@@ -272,6 +272,8 @@ namespace Nit.Pelsario.Comm.SessionManager
                     sessionObjInExecution.OnInternalSessionError -= session_OnInternalSessionError;
                     sessionObjInExecution = null;
                 }
+                if (OnSessionResult != null)
+                    OnSessionResult(sessionResult);
             }
             catch (Exception ex)
             {
@@ -283,8 +285,6 @@ namespace Nit.Pelsario.Comm.SessionManager
         {
             try
             {
-                if (OnSessionError != null)
-                    OnSessionError(error);
                 sessionInExecution = false;
                 if (sessionObjInExecution != null)
                 {
@@ -292,6 +292,8 @@ namespace Nit.Pelsario.Comm.SessionManager
                     sessionObjInExecution.OnInternalSessionError -= session_OnInternalSessionError;
                     sessionObjInExecution = null;
                 }
+                if (OnSessionError != null)
+                    OnSessionError(error);
             }
             catch (Exception ex)
             {
