@@ -213,7 +213,13 @@ namespace Nit.Pelsario.DownloadLib
 			}
 
 			if (t != null)
+			{
 				t.Abort();
+				t.Join();
+				if (currentExecSession > 0)
+					Sc.Close(execute_sessions[currentExecSession - 1]);
+				currentExecSession = 0;
+			}
 
 		}
 
