@@ -51,6 +51,8 @@ namespace CalraVia.GUIDirector.Tests
             Device hall = new Device { Guid = Guid.NewGuid(), Id = "1", DeviceType = "MH200N", ProjectName = "Hall" };
             Device garden = new Device { Guid = Guid.NewGuid(), Id = "1", DeviceType = "MH200N", ProjectName = "Garden" };
 
+            PlantFileManager plantFile = (PlantFileManager)typeof(PlantDataFlowHelper).GetField("_plantFileManager", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dataFlow);
+
             _fixture.Ui(() =>
             {
                 _fixture.Director.guiMaster_NewPlantRequested(this, null);
@@ -59,9 +61,8 @@ namespace CalraVia.GUIDirector.Tests
                 dataFlow.SetProjectName(garden.Guid, "Garden project");
 
                 // a plant never saved asks for its file (DialogsManager.SavePlant); the name it gives:
-                object plantFile = typeof(PlantDataFlowHelper).GetField("_plantFileManager", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dataFlow);
-                ((PlantFileManager)plantFile).SetFileName(file);
-                ((PlantFileManager)plantFile).SetSavedPlantStatus();
+                plantFile.SetFileName(file);
+                plantFile.SetSavedPlantStatus();
 
                 _fixture.Director.guiMaster_SavePlantRequested(this, false);
             });
@@ -79,6 +80,15 @@ namespace CalraVia.GUIDirector.Tests
             _fixture.Ui(() => _fixture.Director.guiMaster_ConfigureDeviceRequested(this, garden));
             Assert.Equal(garden.Guid, _fixture.Director.CurrentDevice.GetGuid());
             Assert.Equal("Garden project", _fixture.Director.CurrentDevice.GetProjectXml().SelectSingleNode("configuratore/setup/projectName").InnerText);
+
+            // a plant file that cannot be written (its folder is gone) leaves the changes unsaved
+            _fixture.Ui(() =>
+            {
+                plantFile.SetFileName(Path.Combine(_work, "gone", "house.plant"));
+                plantFile.SetModifiedPlantStatus();
+                _fixture.Director.guiMaster_SavePlantRequested(this, false);
+            });
+            Assert.True(plantFile.IsModified());
         }
 
         [Fact]

@@ -135,7 +135,6 @@ namespace CalraVia.GUIDirector.DataFlow
 
 				BTUtil.Zip(plantFileName, "PLANT_ARCHIVE_PASSWORD", tmpFolderName, "*.*");
 			}
-			catch { }
 			finally
 			{
 				BTUtil.SafeDeleteDirectory(tmpFolderName);
