@@ -88,7 +88,7 @@ namespace CalraVia.GUIDirector.DataFlow
 				devices.Add(ParseSingleDevice(node));
 
 			if (removePlantXmlFile)
-				RemovePlantXmlFile();
+				BTUtil.SafeDeleteFile(plantFileName);
 
 			return devices;
 		}
