@@ -1111,7 +1111,7 @@ namespace CalraVia.GUIDirector.Utilities
             protocolInfos.DeviceFriendlyName = xnProtocol.SelectSingleNode("deviceFriendlyName").InnerText;
             protocolInfos.DeviceCodeUSB = xnProtocol.SelectSingleNode("deviceCodeUSB").InnerText;
             protocolInfos.DeviceID = xnProtocol.SelectSingleNode("deviceID").InnerText;
-            protocolInfos.SupportedProtocols = ParseSupportedProtocols(PropertyParser.GetIntProperty("appParams/protocol/supportedProtocols"));
+            protocolInfos.SupportedProtocols = ParseSupportedProtocols(GetIntProperty(xnProtocol, "supportedProtocols"));
             protocolInfos.UsbVIdsPids = GetNodeChildrenAttributeValueList(xnProtocol, "usbVidsPids", "value", null);
             protocolInfos.ConfPwd = xnProtocol.SelectSingleNode("passwords/confPwd").InnerText;
             protocolInfos.DefaultPwd = xnProtocol.SelectSingleNode("passwords/defaultPwd").InnerText;
