@@ -92,6 +92,7 @@ namespace calravia.GUIMaster
                 {
                     _errorCollectedEvent(this, new BTException(10, ex));
                 }
+                throw new BTException(10, ex);
             }     
         }       
 
