@@ -88,8 +88,8 @@ namespace Nit.Pelsario.Comm.Command
     ///</returns>
     ///</summary>
     /// <amit returnVarName="AskKeyObjectEx" />
-    /// <amit dispId="50" />
-    [DispId(50)]
+    /// <amit dispId="52" />
+    [DispId(52)]
     public override string ToString()
     {
       return "AskKeyObjectEx";
