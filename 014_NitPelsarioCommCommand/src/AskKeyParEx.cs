@@ -20,7 +20,7 @@ namespace Nit.Pelsario.Comm.Command
             Init(ko_Progr, kPar);
         }
 
-        [System.Runtime.InteropServices.DispId(50)]
+        [System.Runtime.InteropServices.DispId(52)]
         public void Init(byte ko_Progr, byte kPar)
         {
             FieldFT = (byte)FTCMDEx.PrintFT;
