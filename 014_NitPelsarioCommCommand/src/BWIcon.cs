@@ -81,6 +81,9 @@ namespace Nit.Pelsario.Comm.Command
 					this.IconProgressiveIndex = (short)BitConverter.ToUInt16(swappedArray, 0);
 					this.WidthPixel = this.FieldINFO[2];
 					this.HeightPixel = this.FieldINFO[3];
+					byte[] bitmap = new byte[this.FieldINFO.Length - 4];
+					Array.Copy(this.FieldINFO, 4, bitmap, 0, bitmap.Length);
+					this.BitmapArray = bitmap;
 				}
 			}
 		}
