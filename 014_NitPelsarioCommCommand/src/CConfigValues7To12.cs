@@ -69,11 +69,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -116,11 +117,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -184,11 +186,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -279,11 +282,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}

@@ -43,11 +43,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -140,11 +141,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -237,11 +239,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
