@@ -50,11 +50,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -96,11 +97,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -158,11 +160,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -220,11 +223,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -311,11 +315,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
@@ -361,11 +366,12 @@ namespace Nit.Pelsario.Comm.Command
 
 			if ( FieldINFO != null )
 			{
-				THIS.FieldINFO = new byte[ FieldINFO.Length ] ;
+				byte[] info = new byte[ FieldINFO.Length ] ;
 				for ( int i = 0; i < FieldINFO.Length; i ++ )
 				{
-					THIS.FieldINFO[i] = FieldINFO[i] ;
+					info[i] = FieldINFO[i] ;
 				}
+				THIS.FieldINFO = info ;
 			}
 			return THIS ;
 		}
