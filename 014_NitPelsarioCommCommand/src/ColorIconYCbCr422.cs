@@ -60,6 +60,9 @@ namespace Nit.Pelsario.Comm.Command
 					IconProgressiveIndex = BitConverter.ToInt16(b, 0);
 					WidthPixel = FieldINFO[2];
 					HeightPixel = FieldINFO[3];
+					byte[] bmp = new byte[FieldINFO.Length - 4];
+					Array.Copy(FieldINFO, 4, bmp, 0, bmp.Length);
+					BitmapArray = bmp;
 				}
 			}
 		}
