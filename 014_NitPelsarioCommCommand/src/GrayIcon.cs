@@ -104,6 +104,8 @@ namespace Nit.Pelsario.Comm.Command
 					IconProgressiveIndex			= BitConverter.ToInt16(tempArr,0);
 					WidthPixel					= FieldINFO[2];
 					HeightPixel					= FieldINFO[3];
+					BitmapArray					= new byte[FieldINFO.Length - 4];
+					Array.Copy(FieldINFO, 4, BitmapArray, 0, FieldINFO.Length - 4);
 				}
 			}
 		}

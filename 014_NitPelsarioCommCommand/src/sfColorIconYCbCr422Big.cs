@@ -63,6 +63,8 @@ namespace Nit.Pelsario.Comm.Command
                     s2ByteArray[1] = FieldINFO[4];
                     s2ByteArray[0] = FieldINFO[5];
                     HeightPixel = BitConverter.ToInt16(s2ByteArray, 0);
+                    BitmapArray = new byte[value.Length - 6];
+                    Array.Copy(value, 6, BitmapArray, 0, value.Length - 6);
                 }
             }
         }
