@@ -204,7 +204,7 @@ namespace Nit.Pelsario.Comm.Command
         }
 
         [DispId(51)]
-        public new byte[] FieldINFO
+        public override byte[] FieldINFO
         {
             get { return base.FieldINFO; }
             set
@@ -323,7 +323,7 @@ namespace Nit.Pelsario.Comm.Command
         }
 
         [DispId(51)]
-        public new byte[] FieldINFO
+        public override byte[] FieldINFO
         {
             get { return base.FieldINFO; }
             set
@@ -596,7 +596,7 @@ namespace Nit.Pelsario.Comm.Command
         }
 
         [DispId(51)]
-        public new byte[] FieldINFO
+        public override byte[] FieldINFO
         {
             get { return base.FieldINFO; }
             set
@@ -712,7 +712,7 @@ namespace Nit.Pelsario.Comm.Command
         public byte PositionIndex;
 
         [DispId(52)]
-        public new byte[] FieldINFO
+        public override byte[] FieldINFO
         {
             get { return base.FieldINFO; }
             set
