@@ -196,7 +196,7 @@ namespace Nit.Pelsario.Comm.Command
 				base.FieldINFO[9] = TypeNumber;
 				if (ContactNumber != null)
 				{
-					for (int i = 0; i < 48; i++)
+					for (int i = 0; i < 48 && i < ContactNumber.Length; i++)
 						base.FieldINFO[i+10] = ContactNumber[i];
 				}
 				base.FieldINFO[58] = RingtoneIndex;
