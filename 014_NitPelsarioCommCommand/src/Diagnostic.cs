@@ -352,6 +352,7 @@ namespace Nit.Pelsario.Comm.Command
                 serialization[2] = diagnosticState[1];
                 serialization[3] = diagnosticState[2];
                 base.FieldINFO = serialization;
+                Device = device;
                 DiagnosticState = diagnosticState;
             }
         }
