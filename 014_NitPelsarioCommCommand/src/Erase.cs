@@ -268,7 +268,7 @@ namespace Nit.Pelsario.Comm.Command
 			return "ExecuteEraseExx";
 		}
 
-		[DispId(54)]
+		[DispId(55)]
 		public new Nit.Pelsario.Comm.Command.IMessage Clone()
 		{
 			Nit.Pelsario.Comm.Command.ExecuteEraseExx message = new Nit.Pelsario.Comm.Command.ExecuteEraseExx();
