@@ -46,7 +46,8 @@ namespace Nit.Pelsario.Comm.Command
 		[DispId(52)]
 		public new IMessage Clone()
 		{
-			ExecuteNack message = new ExecuteNack();
+			ExecuteNackEx message = new ExecuteNackEx();
+			message.ErrorCode = this.ErrorCode;
 
 			byte[] fieldPD = null;
 			if(this.FieldPD != null)
