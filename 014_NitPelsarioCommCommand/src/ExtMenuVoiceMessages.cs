@@ -986,7 +986,7 @@ namespace Nit.Pelsario.Comm.Command
 
 			if(prefix != null) pl = prefix.Length;
 
-			long Length = pl + 4;
+			long Length = pl + 1;
 			
 			FieldFT = 0x7f;
 			FieldFC = new byte[2] {0xf0, 0x0a};			
