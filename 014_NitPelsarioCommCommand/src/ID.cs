@@ -44,6 +44,8 @@ namespace Nit.Pelsario.Comm.Command
 					tmp[1] = this.FieldINFO[1];
 					tmp[2] = this.FieldINFO[2];
 					tmp[3] = this.FieldINFO[3];
+					if(BitConverter.IsLittleEndian)
+						Array.Reverse(tmp);
 
 					this.Id = BitConverter.ToUInt32(tmp,0);
 				}
