@@ -137,7 +137,7 @@ namespace Nit.Pelsario.Comm.Command
 		[DispId(48)]
 		public new IMessage Clone()
 		{
-			MenuVoice menuVoice = new MenuVoice();
+			MenuVoice menuVoice = (MenuVoice)MemberwiseClone();
 			byte[] array = null;
 			if (FieldPD != null)
 			{
