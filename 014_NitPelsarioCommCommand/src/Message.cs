@@ -237,16 +237,16 @@ namespace Nit.Pelsario.Comm.Command
 			byte fcs2 = 0;
 			byte[] vc;
 			if (this.FieldINFO != null)
-				len = this.FieldFC.Length + this.FieldPD.Length + this.FieldINFO.Length + 1;
+				len = (this.FieldFC != null ? this.FieldFC.Length : 0) + (this.FieldPD != null ? this.FieldPD.Length : 0) + this.FieldINFO.Length + 1;
 			else
-				len = this.FieldFC.Length + this.FieldPD.Length + 1;
+				len = (this.FieldFC != null ? this.FieldFC.Length : 0) + (this.FieldPD != null ? this.FieldPD.Length : 0) + 1;
 
 
 			vc = new byte[len];
 			vc[i++] = this.FieldFT;
-			for (index = 0; index < this.FieldFC.Length; index++)
+			for (index = 0; this.FieldFC != null && index < this.FieldFC.Length; index++)
 				vc[i++] = this.FieldFC[index];
-			for (index = 0; index < this.FieldPD.Length; index++)
+			for (index = 0; this.FieldPD != null && index < this.FieldPD.Length; index++)
 				vc[i++] = this.FieldPD[index];
 			if (this.FieldINFO != null)
 			{
