@@ -135,10 +135,15 @@ namespace Nit.Pelsario
                     InitAsk();
                 }
 
+                private AskSDSourceInfo(SDSourceInfo si)
+                    : base(si)
+                {
+                }
+
                 [DispId(60)]
                 new public IMessage Clone()
                 {
-                    return new AskSDSourceInfo();
+                    return new AskSDSourceInfo(this);
                 }
                 [DispId(61)]
                 new public string ToString()
@@ -348,10 +353,15 @@ namespace Nit.Pelsario
                     InitAsk();
                 }
 
+                private AskRingtoneInfo(RingtoneInfo si)
+                    : base(si)
+                {
+                }
+
                 [DispId(60)]
                 new public IMessage Clone()
                 {
-                    return new AskRingtoneInfo();
+                    return new AskRingtoneInfo(this);
                 }
                 [DispId(61)]
                 new public string ToString()
