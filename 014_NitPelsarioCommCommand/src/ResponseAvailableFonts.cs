@@ -29,7 +29,8 @@ namespace Nit.Pelsario.Comm.Command
 			base.FieldFC = array;
 			if (availableFontsHeight != null)
 			{
-				byte[] array2 = BitConverter.GetBytes(availableFontsHeight.Length);
+				byte[] array2 = new byte[1];
+				array2[0] = (byte)availableFontsHeight.Length;
 				base.FieldPD = array2;
 				byte[] array3 = new byte[availableFontsHeight.Length];
 				for (int i = 0; i < availableFontsHeight.Length; i++)
@@ -37,6 +38,7 @@ namespace Nit.Pelsario.Comm.Command
 					array3[i] = availableFontsHeight[i];
 				}
 				base.FieldINFO = array3;
+				AvailableFontsHeight = array3;
 			}
 			else
 			{
