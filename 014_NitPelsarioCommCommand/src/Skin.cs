@@ -171,6 +171,8 @@ namespace Nit.Pelsario.Comm.Command
 		public new IMessage Clone()
 		{
 			Skin retour = new Skin();
+			retour.FieldFT = FieldFT;
+			retour.FieldFC = (FieldFC != null) ? (Byte[])FieldFC.Clone() : null;
 			#region Copie de FieldPD
 
 			Byte[]	buffFieldPD	= null;			// Buffer du FieldPD
