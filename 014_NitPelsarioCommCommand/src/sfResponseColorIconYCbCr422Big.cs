@@ -93,7 +93,7 @@ namespace Nit.Pelsario.Comm.Command
             return true;
         }
 
-        [DispId(53)]
+        [DispId(54)]
         public new IMessage Clone()
         {
             sfResponseColorIconYCbCr422Big sfResponseColorIconYCbCr422Big2 = new sfResponseColorIconYCbCr422Big();
