@@ -357,9 +357,11 @@ namespace Nit.Pelsario.UploadLib
 
                 sc = new SessionController();
                 session = sc.CreateSession(String.Empty);
-                sc.OnSessionError += new SessionController.OnSessionErrorEventHandler(sc_OnSessionError);
                 if (!safety_close)
+                {
+                    sc.OnSessionError += new SessionController.OnSessionErrorEventHandler(sc_OnSessionError);
                     sc.OnSessionResult += new SessionController.OnSessionResultEventHandler(sc_OnCloseSessionResult);
+                }
                 else
                     safety_close = false;
 
@@ -406,6 +408,11 @@ namespace Nit.Pelsario.UploadLib
                 if (OnUploadResult != null)
                     OnUploadResult(UploadError.None, "Upload end ok.", response_session);
 
+            }
+            else
+            {
+                if (OnUploadResult != null)
+                    OnUploadResult(UploadError.EndOfConfig_Error, "Error closing upload.", response_session);
             }
         }
 
@@ -535,6 +542,7 @@ namespace Nit.Pelsario.UploadLib
             {
                 if (OnUploadResult != null)
                     OnUploadResult(UploadError.Upload_Error, "Error uploading with puncual politics.", null);
+                safety_close = true;
                 Close();
             }
 
@@ -619,6 +627,7 @@ namespace Nit.Pelsario.UploadLib
             }
             else
             {
+                this.internalCounter = 0;
 
                 // Controllo sulle coda per eventuale nuovo upload
                 if (askMessageQueue.Count > 0)
