@@ -53,7 +53,7 @@ namespace CalraVia.SVM.Model.RulesImplementation.DependencyRules
                 foreach (XmlNode slaveNode in slaveNodes)
                 {
                     string slaveLeaf = slaveNode.SelectSingleNode(_leafValues.Leaf).InnerText;
-                    if (Check(doc, slaveLeaf, masterLeaf))
+                    if (!Check(doc, slaveLeaf, masterLeaf))
                     {
                         var wrongItem = new ValidityItem { Severity = GetSeverity() };
 
