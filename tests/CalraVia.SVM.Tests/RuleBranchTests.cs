@@ -115,6 +115,21 @@ namespace CalraVia.SVM.Tests
         }
 
         [Fact]
+        public void ConditionedRulesPassOverAnItemWithoutTheSlaveLeaf()
+        {
+            const string body = "<masterLeaf dataSource=\"p/items\" leaf=\"src\"/><slaveLeaf dataSource=\"p/items\" leaf=\"dst\"/>"
+                + "<controlLeaf dataSource=\"p/items\" leaf=\"on\"><compare>EQUALS</compare><value>1</value></controlLeaf>";
+            const string doc = "<p><items>"
+                + "<item id=\"1\"><on>1</on><src>a</src><dst>b</dst></item>"
+                + "<item id=\"2\"><on>1</on><src>a</src></item>"
+                + "</items></p>";
+
+            List<ValidityItem> items = Check("ConditionedDynamicValueDependency", body, doc);
+
+            Assert.Equal("1", string.Join(",", items.Select(i => i.ItemId)));
+        }
+
+        [Fact]
         public void SameMacAddressOnTwoDevicesIsReportedForEach()
         {
             const string device = "<device><guid>{0}</guid><id>{1}</id><deviceType>1</deviceType><projectName>P{1}</projectName><macAddress>00:11:22:33:44:55</macAddress><passwordOpen>x</passwordOpen></device>";

@@ -40,6 +40,10 @@ namespace CalraVia.SVM.Model.RulesImplementation.ValueDependencyRules.Conditione
             foreach(DynamicValidationInfos sdvi in sourceValumesConditioned)
             {
                 DynamicValidationInfos tdvi = targetValumesConditioned.FirstOrDefault(d => d.Id == sdvi.Id);
+                if (tdvi == null)
+                {
+                    continue;
+                }
                 switch (dynamicValueRuleType)
                 {
                     case DynamicValueRuleType.DynamicValueConflict:
