@@ -233,6 +233,7 @@ namespace CalraVia.SVM
             {
                 new Thread(() =>
                 {
+                    lock (_lockObject)
                     try
                     {
                         List<XmlDocument> allXmlDocs = new List<XmlDocument>();
