@@ -182,7 +182,7 @@ namespace CalraVia.SVM.Utility
                     }
                 }
 
-                if (realEnd <= realStart || realEnd > valueLen)
+                if (realEnd <= realStart || realEnd > valueLen || realStart < 0)
                 {
                     newValue = null;
                     return false;
