@@ -60,6 +60,10 @@ namespace CalraVia.SVM.Utility
             foreach (XmlNode item in itemsList)
             {
                 XmlNode dataSourceNode = (nid.DataSource != null) ? item.SelectSingleNode(nid.Leaf) : item;
+                if (dataSourceNode == null)
+                {
+                    continue;
+                }
 
                 string toCheck = ((nid.Attribute != null) && (dataSourceNode.Attributes[nid.Attribute] != null)) ? dataSourceNode.Attributes[nid.Attribute].InnerText : dataSourceNode.InnerXml;
 
@@ -343,6 +347,10 @@ namespace CalraVia.SVM.Utility
             foreach (XmlNode item in itemsList)
             {
                 XmlNode dataSourceNode = item.SelectSingleNode(nid.Leaf);
+                if (dataSourceNode == null)
+                {
+                    continue;
+                }
                 string itemId = item.Attributes["id"].InnerText;
                 if(idsToCheck.Contains(itemId))
                 {
