@@ -93,7 +93,8 @@ namespace CalraVia.SVM.Utility
                 foreach (XmlNode loopNode in nodeList)
                 {
                     if (dataSource != null && dataSource.Length > 0 &&
-                        loopNode.SelectSingleNode(dataSource[0]).SelectSingleNode(id.Attribute) == null)
+                        (loopNode.SelectSingleNode(dataSource[0]) == null ||
+                         loopNode.SelectSingleNode(dataSource[0]).SelectSingleNode(id.Attribute) == null))
                     {
                         continue;
                     }
@@ -152,6 +153,7 @@ namespace CalraVia.SVM.Utility
                                 Id = xmlAttribute == null ? null : xmlAttribute.Value,
                                 Value = (id.UseTab) ? NormalizeLeafValue(GetLeafValue(loopNode, id)) : GetLeafValue(loopNode, id)
                             };
+                            result.Add(info);
                             break;
                     }
                 }
