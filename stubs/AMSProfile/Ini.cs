@@ -1,6 +1,6 @@
 // Stand-in for AMS.Profile.Ini of the third-party AMS.Profile library, which no registry serves.
 // It really reads and writes the INI file ("[Section]" lines and "entry=value" lines under them),
-// with only the members that 007 IniFileManager calls. Section and entry names are compared
+// with only the members that IniFileManager calls. Section and entry names are compared
 // without regard to case, as Windows' profile functions do.
 using System;
 using System.Collections.Generic;

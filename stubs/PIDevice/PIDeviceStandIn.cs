@@ -1,5 +1,5 @@
 // Stand-in for a PI device on the far end of a serial line (for tests; a pseudo-terminal made by
-// socat). It answers what 004/008 send it:
+// socat). It answers what the PI provider and PIProviderLowLevel send it:
 // - "$E0\r": the kick into the bootloader (no answer);
 // - bootloader frames STX STX payload checksum ETX (STX 0x0F, ETX 0x04, DLE 0x05 escapes): version
 //   (0) answers bootloader 250.4, erase (3), write flash (2) / EEPROM (5) store the bytes, read

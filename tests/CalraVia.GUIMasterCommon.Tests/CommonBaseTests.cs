@@ -28,13 +28,13 @@ namespace CalraVia.GUIMasterCommon.Tests
             InitFolders();
             try
             {
-                // folders asked for under the names 012/013/017 use are registered and created
+                // folders asked for under the names the director, GUIMaster and SDC use are registered and created
                 Assert.Equal(AppFolderManager.AppDataFolder, AppFolderManager.GetFolder(FolderTypes.AppData));
                 Assert.True(Directory.Exists(AppFolderManager.GetFolder(FolderTypes.Tmp)));
                 Assert.True(Directory.Exists(AppFolderManager.GetFolder(FolderTypes.SkinRepo)));
                 Assert.StartsWith(AppFolderManager.GetFolder(FolderTypes.TemporaryFolder), AppFolderManager.CreateMyTempFolderName());
 
-                // first start (012 ReadIniFile): no entries yet, defaults written, then the language changed
+                // first start (the director's ReadIniFile): no entries yet, defaults written, then the language changed
                 string iniPath = Path.Combine(AppFolderManager.GetFolder(FolderTypes.AppData), "app.ini");
                 File.Delete(iniPath);
                 IniFileManager.CreateIni(iniPath);
@@ -74,7 +74,7 @@ namespace CalraVia.GUIMasterCommon.Tests
             {
                 File.Delete(logFile);
 
-                // 012 InitApplication then ActivateLogs(level from the ini)
+                // the director's InitApplication then ActivateLogs(level from the ini)
                 LogManager.CreateLogFile();
                 LogManager.Log("not written");
                 LogManager.SetLogLevel(1);

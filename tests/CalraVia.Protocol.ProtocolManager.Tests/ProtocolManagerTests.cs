@@ -140,7 +140,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
             return port;
         }
 
-        /// <summary>Runs the operations, one after the other, on a PELSARIO device, as 012's PelsarioManager describes it, with the device stand-in on serial port COM42.</summary>
+        /// <summary>Runs the operations, one after the other, on a PELSARIO device, as the director's PelsarioManager describes it, with the device stand-in on serial port COM42.</summary>
         private bool LaunchOnSerialDevice(Action<Device> prepare, out Device device, out PELSARIOSingleDeviceInfo pelsario, params ProtocolOperationInfo[] operations)
         {
             using (var line = new PtyPair("COM42"))

@@ -1,7 +1,7 @@
 namespace CalraVia.Pelsario.ServerMD
 {
     /// <summary>
-    /// Context in which a Pelsario device is driven (012 PelsarioManagerMD sets Normal on the MultiDeviceInfo).
+    /// Context in which a Pelsario device is driven (the director's PelsarioManagerMD sets Normal on the MultiDeviceInfo).
     /// </summary>
     public enum DeviceContext
     {
