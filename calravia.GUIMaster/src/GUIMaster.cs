@@ -90,9 +90,9 @@ namespace calravia.GUIMaster
             {
                 if (_errorCollectedEvent != null)
                 {
-                    _errorCollectedEvent(this, new BTException(10, ex));
+                    _errorCollectedEvent(this, new BTException((int)ErrorCodes.cantConstructGUIMaster, ex));
                 }
-                throw new BTException(10, ex);
+                throw new BTException((int)ErrorCodes.cantConstructGUIMaster, ex);
             }     
         }       
 
