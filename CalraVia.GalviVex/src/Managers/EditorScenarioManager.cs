@@ -211,8 +211,7 @@ namespace CalraVia.GalviVex.Managers
 			CalraVia.GalviVex.Model.EditorScenarioInfo editorScenario = _parameter.EditorScenario;
 
 			bool textId = GalviVexUtility.TextId;
-			string parentXML = editorScenario.FileToOpen;
-			parentXML = GetFileToOpen;
+			string parentXML = GetFileToOpen;
 			string parentLang = SDCCommonUtils.ConvertLangIso(GalviVexUtility.LangCode).ToUpper();
 			string projectName = string.Format("{0} - {1}", _applicationName, editorScenario.ProjectName);
 
