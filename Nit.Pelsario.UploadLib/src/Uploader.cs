@@ -305,6 +305,7 @@ namespace Nit.Pelsario.UploadLib
                         this.current_ask = ask;
                         this.expected_response = response;
                         this.start_info_value = ask.FieldINFO;
+                        this.internalCounter = 0;
                         UploadCounterInternal(ask, response);
                         break;
                     case UploadPolitic.UploadNext:
@@ -518,6 +519,7 @@ namespace Nit.Pelsario.UploadLib
                             this.start_info_value = ask.FieldINFO;
                             sc = new SessionController();
                             this.session = sc.CreateSession(String.Empty);
+                            this.internalCounter = 0;
                             UploadCounterInternal(ask, response);
                             break;
                         case UploadPolitic.UploadNext:
@@ -627,7 +629,6 @@ namespace Nit.Pelsario.UploadLib
             }
             else
             {
-                this.internalCounter = 0;
 
                 // Controllo sulle coda per eventuale nuovo upload
                 if (askMessageQueue.Count > 0)
@@ -744,6 +745,7 @@ namespace Nit.Pelsario.UploadLib
                             this.start_info_value = ask.FieldINFO;
                             sc = new SessionController();
                             this.session = sc.CreateSession(String.Empty);
+                            this.internalCounter = 0;
                             UploadCounterInternal(ask, response);
                             break;
                         case UploadPolitic.UploadNext:
