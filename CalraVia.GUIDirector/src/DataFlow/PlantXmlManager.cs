@@ -227,11 +227,6 @@ namespace CalraVia.GUIDirector.DataFlow
 			return plantDevice;
 		}
 
-		private void RemovePlantXmlFile()
-		{
-			BTUtil.SafeDeleteFile(_plantXmlFullPath);
-		}
-
 		private XmlNode CreateSingleDeviceNode(XmlDocument doc, PlantDevice plantDevice)
 		{
 			XmlNode deviceNode = doc.CreateElement(deviceTag);
