@@ -62,14 +62,13 @@ namespace OEditor40
             new XElement("scenarios").Save(FileToOpen);
         }
 
-        /// <summary>The CSV of the scenario file osj (beside FileToOpen when it has no folder).</summary>
+        /// <summary>The CSV of the scenario file osj.</summary>
         public int MAKECSV(ref string osj, ref string csv)
         {
-            string file = Path.Combine(Path.GetDirectoryName(FileToOpen), osj);
-            if (!File.Exists(file))
+            if (!File.Exists(osj))
                 return (int)MAKECVSERRORS.CollectionNotFound;
 
-            string[] lines = XElement.Load(file).Elements("scenario").Select(s => string.Join(";", s.Attributes().Select(a => a.Value))).ToArray();
+            string[] lines = XElement.Load(osj).Elements("scenario").Select(s => string.Join(";", s.Attributes().Select(a => a.Value))).ToArray();
             try
             {
                 File.WriteAllLines(csv, lines);
