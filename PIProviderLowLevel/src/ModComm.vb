@@ -478,7 +478,7 @@ errConnectPIC:
                             Case 0 To 31
                                 infc = ExtAddr * &H10000 + (Addr And &HFFF0)
                                 l = 0
-                                Do While l < BytesPerRow
+                                Do While l < BytesPerRow + TT
                                     STR = Dec2Hex(infc, 6) & " "
                                     For i = l To l + 15
                                         STR = STR & Dec2Hex(DATA2write(i), 2) & " "
@@ -491,7 +491,7 @@ errConnectPIC:
                             Case 32
                                 infc = ExtAddr * &H10000 + CShort(Addr And &HFFF0)
                                 l = 0
-                                Do While l < BytesPerRow
+                                Do While l < BytesPerRow + TT
                                     STR = Dec2Hex(infc, 6) & " "
                                     For i = l To l + 15
                                         STR = STR & Dec2Hex(DATA2write(i), 2) & " "
@@ -504,7 +504,7 @@ errConnectPIC:
                             Case 48
                                 infc = ExtAddr * &H10000 + CShort(Addr And &HFFF0)
                                 l = 0
-                                Do While l < BytesPerRow
+                                Do While l < BytesPerRow + TT
                                     STR = Dec2Hex(infc, 6) & " "
                                     For i = l To l + 15
                                         STR = STR & Dec2Hex(DATA2write(i), 2) & " "
@@ -517,7 +517,7 @@ errConnectPIC:
                             Case 240
                                 infc = Addr And &HFFF0
                                 l = 0
-                                Do While l < BytesPerRow
+                                Do While l < BytesPerRow + TT
                                     STR = Dec2Hex(infc, 6) & " "
                                     For i = l To l + 15
                                         STR = STR & Dec2Hex(DATA2write(i), 2) & " "

@@ -252,7 +252,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
                 "[PIC18F452]\npmrangelow=000200\npmrangehigh=00023F\neerangelow=F00000\neerangehigh=F000FF\n" +
                 "usrrangelow=200000\nusrrangehigh=200007\ncfgrangelow=300000\ncfgrangehigh=30000D\n" +
                 "bytesperaddr=1\nmaxpacketsize=64\neraseblock=64\nreadblock=1\nwriteblock=8\ndevicetype=1\n");
-            File.WriteAllText(Path.Combine(pack, "FIRMWARE.HEX"), HexRecord(0x200, 0, image) + "\n" + HexRecord(0, 1, new byte[0]) + "\n");
+            File.WriteAllText(Path.Combine(pack, "FIRMWARE.HEX"), HexRecord(0x200, 0, image) + "\n" + HexRecord(0x218, 0, image) + "\n" + HexRecord(0, 1, new byte[0]) + "\n");
             string servicePack = Path.Combine(_work, "servicepack.zip");
             BTUtil.Zip(servicePack, "sp-pwd", pack, "*");
 
@@ -268,6 +268,7 @@ namespace CalraVia.Protocol.ProtocolManager.Tests
                 Assert.True(device.BootKickSeen);
                 Assert.Equal(2, device.ErasedBlocks);
                 Assert.Equal(image, Enumerable.Range(0x200, 16).Select(a => device.Flash[a]).ToArray());
+                Assert.Equal(image, Enumerable.Range(0x218, 16).Select(a => device.Flash[a]).ToArray());
                 File.Delete(port);
             }
         }
