@@ -261,7 +261,7 @@ Module ModGenSft
 						' TEXTSTART was already read at the top of this pass, and that read writes
 						' the key if it is missing. This default therefore applies only if that
 						' write failed.
-						BlockStart = CInt("&h" & GetFromINI("MEMRANGE", "TEXTSTART", "F80000"))
+						BlockStart = CInt("&h" & GetFromINI("MEMRANGE", "TEXTSTART", "1EC000"))
 
 					Case 3
 						FileName = FileSkin
@@ -381,6 +381,8 @@ Module ModGenSft
 			r = 1
 			ProvResponse = ProtPI_SendCMD(224, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
 			If ProvResponse <> -1 Then Err.Raise(10001, , ERROUT)
+		Else
+			Err.Raise(10001, , ERROUT)
 		End If
 
 		ProvResponse = (ProtPI_ClosePort(CShort(ComPort), COMM, tmpStr))
