@@ -384,9 +384,9 @@ ErrHand:
             LngI = UBound(Bout) + UBound(Arg6) + 1
             ReDim Preserve Bout(LngI)
 
-            For LndxPart = LBound(Arg5) To UBound(Arg6)
+            For LndxPart = LBound(Arg6) To UBound(Arg6)
                 LndxOut = LndxOut + 1
-                If ArgNocEncode = 5 Then
+                If ArgNocEncode = 6 Then
                     Bout(LndxOut) = Arg6(LndxPart)
                 Else
                     Bout(LndxOut) = Arg6(LndxPart) + &H80S
@@ -542,7 +542,7 @@ ErrHand:
 
             For LndxPart = LBound(Arg6) To UBound(Arg6)
                 LndxOut = LndxOut + 1
-                If ArgNocEncode = 5 Then
+                If ArgNocEncode = 6 Then
                     Bout(LndxOut) = Arg6(LndxPart)
                 Else
                     Bout(LndxOut) = Arg6(LndxPart) + &H80S
@@ -559,7 +559,7 @@ ErrHand:
 
             For LndxPart = LBound(Arg7) To UBound(Arg7)
                 LndxOut = LndxOut + 1
-                If ArgNocEncode = 5 Then
+                If ArgNocEncode = 7 Then
                     Bout(LndxOut) = Arg7(LndxPart)
                 Else
                     Bout(LndxOut) = Arg7(LndxPart) + &H80S
@@ -576,7 +576,7 @@ ErrHand:
 
             For LndxPart = LBound(Arg8) To UBound(Arg8)
                 LndxOut = LndxOut + 1
-                If ArgNocEncode = 5 Then
+                If ArgNocEncode = 8 Then
                     Bout(LndxOut) = Arg8(LndxPart)
                 Else
                     Bout(LndxOut) = Arg8(LndxPart) + &H80S
@@ -593,7 +593,7 @@ ErrHand:
 
             For LndxPart = LBound(Arg9) To UBound(Arg9)
                 LndxOut = LndxOut + 1
-                If ArgNocEncode = 5 Then
+                If ArgNocEncode = 9 Then
                     Bout(LndxOut) = Arg9(LndxPart)
                 Else
                     Bout(LndxOut) = Arg9(LndxPart) + &H80S
@@ -610,7 +610,7 @@ ErrHand:
 
             For LndxPart = LBound(Arg10) To UBound(Arg10)
                 LndxOut = LndxOut + 1
-                If ArgNocEncode = 5 Then
+                If ArgNocEncode = 10 Then
                     Bout(LndxOut) = Arg10(LndxPart)
                 Else
                     Bout(LndxOut) = Arg10(LndxPart) + &H80S
@@ -627,7 +627,7 @@ ErrHand:
 
             For LndxPart = LBound(Arg11) To UBound(Arg11)
                 LndxOut = LndxOut + 1
-                If ArgNocEncode = 5 Then
+                If ArgNocEncode = 11 Then
                     Bout(LndxOut) = Arg11(LndxPart)
                 Else
                     Bout(LndxOut) = Arg11(LndxPart) + &H80S
@@ -728,10 +728,12 @@ ErrHand:
             BoutTemp(4) = &H4
             Ins2Log("TX<-RESET", False)
             COMMObj.Write(BoutTemp, 0, BoutTemp.Length)
+            L_res = True
         End If
 
         ' The port is closed whether or not the open and the write happened.
         LngI = ProtPI_ClosePort(ComPort, COMMObj, ERROUT)
+        ProtPI_ResetDevice = L_res
 
     End Function
     ''' <summary>
@@ -805,7 +807,7 @@ ErrHand:
                 ' is detected. In that case the new bytes become the buffer; otherwise they are
                 ' appended after the existing ones.
                 BuffLenght = UBound(BytesBuff)
-                If Err.Number <> 0 And BuffLenght = 0 Then
+                If Err.Number <> 0 Then
                     BytesBuff = VB6.CopyArray(BytesIn)
                 Else
                     BuffLenght = UBound(BytesBuff)
@@ -841,10 +843,10 @@ ErrHand:
 
                             LndxEOT = LngI
 
-                            ' The SOH search runs backward from the end of the buffer. It stops at
+                            ' The SOH search runs backward from this EOT. It stops at
                             ' the first 0x01 it meets, because both branches below leave this
                             ' loop.
-                            For LngJ = UBound(BytesBuff) To LBound(BytesBuff) Step -1
+                            For LngJ = LndxEOT To LBound(BytesBuff) Step -1
                                 Select Case BytesBuff(LngJ)
                                     Case &H1S ''SOH
                                         LndxSOH = LngJ
@@ -997,7 +999,7 @@ ErrHand:
                 'leggi eventuali bytes rimasti anche prima
                 On Error Resume Next
                 BuffLenght = UBound(BytesBuff)
-                If Err.Number <> 0 And BuffLenght = 0 Then
+                If Err.Number <> 0 Then
                     BytesBuff = VB6.CopyArray(BytesIn)
                 Else
                     BuffLenght = UBound(BytesBuff)
@@ -1025,7 +1027,7 @@ ErrHand:
 
                             LndxEOT = LngI
 
-                            For LngJ = UBound(BytesBuff) To LBound(BytesBuff) Step -1
+                            For LngJ = LndxEOT To LBound(BytesBuff) Step -1
                                 Select Case BytesBuff(LngJ)
                                     Case &H1S ''SOH
                                         LndxSOH = LngJ
@@ -1055,6 +1057,7 @@ ErrHand:
                                             Exit For
 
                                         Else
+                                            On Error GoTo Errhand
                                             LngRetValue = ProtPI_SendNACK(COMMObj, ERROUT)
                                             Err.Raise(10001, , ERROUT)
                                         End If
@@ -1151,7 +1154,7 @@ ErrHand:
                 'leggi eventuali bytes rimasti anche prima
                 On Error Resume Next
                 BuffLenght = UBound(BytesBuff)
-                If Err.Number <> 0 And BuffLenght = 0 Then
+                If Err.Number <> 0 Then
                     BytesBuff = VB6.CopyArray(BytesIn)
                 Else
                     BuffLenght = UBound(BytesBuff)
@@ -1179,7 +1182,7 @@ ErrHand:
 
                             LndxEOT = LngI
 
-                            For LngJ = UBound(BytesBuff) To LBound(BytesBuff) Step -1
+                            For LngJ = LndxEOT To LBound(BytesBuff) Step -1
                                 Select Case BytesBuff(LngJ)
                                     Case &H1S ''SOH
                                         LndxSOH = LngJ
@@ -1211,6 +1214,7 @@ ErrHand:
                                             Exit For
 
                                         Else
+                                            On Error GoTo Errhand
                                             LngRetValue = ProtPI_SendNACK(COMMObj, ERROUT)
                                             Err.Raise(10001, , ERROUT)
                                         End If
@@ -1399,7 +1403,7 @@ Errhand:
                     'leggi eventuali bytes rimasti anche prima
                     On Error Resume Next
                     BufLen = UBound(BytesBuff)
-                    If Err.Number <> 0 And BufLen = 0 Then
+                    If Err.Number <> 0 Then
                         BytesBuff = VB6.CopyArray(BytesIn)
                     Else
                         BufLen = UBound(BytesBuff)
@@ -1584,7 +1588,7 @@ ErrHand:
                     'leggi eventuali bytes rimasti anche prima
                     On Error Resume Next
                     BuffLenght = UBound(BytesBuff)
-                    If Err.Number <> 0 And BuffLenght = 0 Then
+                    If Err.Number <> 0 Then
                         BytesBuff = VB6.CopyArray(BytesIn)
                     Else
                         BuffLenght = UBound(BytesBuff)
@@ -1752,7 +1756,7 @@ ErrHand:
                     'leggi eventuali bytes rimasti anche prima
                     On Error Resume Next
                     BuffLenght = UBound(BytesBuff)
-                    If Err.Number <> 0 And BuffLenght = 0 Then
+                    If Err.Number <> 0 Then
                         BytesBuff = VB6.CopyArray(BytesIn)
                     Else
                         BuffLenght = UBound(BytesBuff)
@@ -1909,7 +1913,7 @@ ErrHand:
                     'leggi eventuali bytes rimasti anche prima
                     On Error Resume Next
                     BuffLenght = UBound(BytesBuff)
-                    If Err.Number <> 0 And BuffLenght = 0 Then
+                    If Err.Number <> 0 Then
                         BytesBuff = VB6.CopyArray(BytesIn)
                     Else
                         BuffLenght = UBound(BytesBuff)
@@ -1933,7 +1937,7 @@ ErrHand:
                             Case lccNACKb
                                 'FOUND NACK
                                 Ins2Log("RX->NACK", False)
-                                OKEx = True
+                                OKEx = False
 
                                 'crop the buffer
                                 If LngI < UBound(BytesBuff) Then

@@ -84,6 +84,12 @@ Public Class ProtPITests
         Assert.Equal(2, r.Item1)
         Assert.Equal(3, r.Item2.Count)
         Assert.Equal("Cannot send command to device", err)
+
+        ' A stray byte ahead of the NACK, then the ACK of the resend.
+        _device.Write(New Byte() {0}, 0, 1)
+        r = SendWithAnswers(&H65, New Byte()() {}, New Byte() {&H15, &H6}, err)
+        Assert.Equal(-1, r.Item1)
+        Assert.Equal(2, r.Item2.Count)
     End Sub
 
     <Fact>
@@ -111,6 +117,27 @@ Public Class ProtPITests
         Assert.Equal(New Byte() {0, 0, 1, 2}, a2)
         Assert.Equal(New Byte() {3, 4, 5, 6}, a3)
         Assert.Equal(New Byte() {&H6}, PtyPair.ReadUntil(_device, &H6))
+    End Sub
+
+    <Fact>
+    Public Sub WaitCMD_PassesOverAnotherFrameAndTakesTheAwaitedOneAheadOfTheNext()
+        Dim other = Frame(&HA6, New Byte() {0, 0, 0, 1}, New Byte() {0, 0, 0, 2})
+        Dim awaited = Frame(&HA5, New Byte() {0, 0, &HA, 1}).Concat(New Byte() {&H1, &HA5}).ToArray()
+        _device.Write(other, 0, other.Length)
+        Dim device = Threading.Tasks.Task.Run(
+            Sub()
+                PtyPair.ReadUntil(_device, &H6)
+                _device.Write(awaited, 0, awaited.Length)
+            End Sub)
+        Dim a1, a2, a3, a4, a5, buffOut As Byte()
+        Dim numArg As Integer
+        Dim err As String = ""
+        Dim ok = ModProtPI.ProtPI_WaitCMD(&HA5, a1, a2, a3, a4, a5, numArg, buffOut, _port, err)
+        device.Wait(10000)
+        Assert.True(ok, err)
+        Assert.Equal(1, numArg)
+        Assert.Equal(New Byte() {0, 0, &HA, 1}, a1)
+        Assert.Equal(New Byte() {&H1, &HA5}, buffOut)
     End Sub
 
     <Fact>
