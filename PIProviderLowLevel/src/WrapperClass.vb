@@ -147,6 +147,7 @@ Public Class WrapperClass
     Dim lcVerMinFRW As Integer
     Dim lcVerRevFRW As Integer
     Dim lcVerMajFPGA As Integer
+    Private Shared lcHookedInstance As WrapperClass
 
     'This function is just used to test the capability of a CLR Component to be accessed by SSIS Tasks
     Function Hello() As String
@@ -408,6 +409,8 @@ Public Class WrapperClass
 end_FireCmdDWNWrapper:
         ERROUT = "FireCmdDWNWrapper error:" & Err.Description
         FireCmdDWNWrapper = False
+        Dim ERROUTTMP As String = ""
+        Call ProtPI_ClosePort(CShort(myComport), COMM, ERROUTTMP)
         ' DisconnectPic runs on every error, including errors raised before ConnectPIC was called.
         Call DisconnectPic()
         Exit Function
@@ -740,6 +743,7 @@ end_validate_objects:
                                     End If
                                 End If
                             Next
+                            If Not lcUnicaSessione Then Exit For
 
                         End If
 
@@ -953,6 +957,12 @@ end_validate_objects:
         ARTCurrent = artValue
         BrandCurrent = brandValue
         DEBUG_APP = dbgValue
+        If lcHookedInstance IsNot Nothing Then
+            RemoveHandler ModGenSft.OnInsLogForWrapperClass, AddressOf lcHookedInstance.InsLogForWrapperClass
+            RemoveHandler ModComm.NotifyModComm, AddressOf lcHookedInstance.NotifyModCommWrapperClass
+            RemoveHandler ModGenSft.NotifyModGen, AddressOf lcHookedInstance.NotifyModCommWrapperClass
+        End If
+        lcHookedInstance = Me
         'the Ins2Log routine is overidden
         AddHandler ModGenSft.OnInsLogForWrapperClass, AddressOf InsLogForWrapperClass
         'similarly the NotifyModComm routine is overidden
