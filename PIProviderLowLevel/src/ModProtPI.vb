@@ -823,8 +823,8 @@ ErrHand:
             ' so the wait completes without a device.
             If DEBUG_APP = True Then
                 ReDim BytesBuff(1)
-                BytesBuff(0) = &H4S
-                BytesBuff(1) = &H1S
+                BytesBuff(0) = lccEOTb
+                BytesBuff(1) = lccSOHb
             End If
 
             ' If the buffer is still Nothing, this UBound fails and the scan below is skipped
@@ -838,7 +838,7 @@ ErrHand:
                 ' loop, even when no new input arrives.
                 For LngI = LBound(BytesBuff) To UBound(BytesBuff)
                     Select Case BytesBuff(LngI)
-                        Case &H4S  ' EOT
+                        Case lccEOTb
                             'matched
 
                             LndxEOT = LngI
@@ -848,7 +848,7 @@ ErrHand:
                             ' loop.
                             For LngJ = LndxEOT To LBound(BytesBuff) Step -1
                                 Select Case BytesBuff(LngJ)
-                                    Case &H1S ''SOH
+                                    Case lccSOHb
                                         LndxSOH = LngJ
 
                                         LngRetValue = ValidateFrame(CMD2Wait, BytesBuff, LndxSOH, LndxEOT, CMDFound, Arg1, Arg2, Arg3, Arg4, Arg5, NumArg, ERROUT)
@@ -1012,8 +1012,8 @@ ErrHand:
             On Error Resume Next
             If DEBUG_APP = True Then
                 ReDim BytesBuff(1)
-                BytesBuff(0) = &H4S
-                BytesBuff(1) = &H1S
+                BytesBuff(0) = lccEOTb
+                BytesBuff(1) = lccSOHb
             End If
 
             BuffLenght = UBound(BytesBuff)
@@ -1022,14 +1022,14 @@ ErrHand:
             If Err.Number = 0 Then
                 For LngI = LBound(BytesBuff) To UBound(BytesBuff)
                     Select Case BytesBuff(LngI)
-                        Case &H4S  ' EOT
+                        Case lccEOTb
                             'matched
 
                             LndxEOT = LngI
 
                             For LngJ = LndxEOT To LBound(BytesBuff) Step -1
                                 Select Case BytesBuff(LngJ)
-                                    Case &H1S ''SOH
+                                    Case lccSOHb
                                         LndxSOH = LngJ
 
                                         ' ValidateFrame_6ARG returns a Boolean, and True reads as
@@ -1167,8 +1167,8 @@ ErrHand:
             On Error Resume Next
             If DEBUG_APP = True Then
                 ReDim BytesBuff(1)
-                BytesBuff(0) = &H4S
-                BytesBuff(1) = &H1S
+                BytesBuff(0) = lccEOTb
+                BytesBuff(1) = lccSOHb
             End If
 
             BuffLenght = UBound(BytesBuff)
@@ -1177,14 +1177,14 @@ ErrHand:
             If Err.Number = 0 Then
                 For LngI = LBound(BytesBuff) To UBound(BytesBuff)
                     Select Case BytesBuff(LngI)
-                        Case &H4S  ' EOT
+                        Case lccEOTb
                             'matched
 
                             LndxEOT = LngI
 
                             For LngJ = LndxEOT To LBound(BytesBuff) Step -1
                                 Select Case BytesBuff(LngJ)
-                                    Case &H1S ''SOH
+                                    Case lccSOHb
                                         LndxSOH = LngJ
 
                                         LngRetValue = ValidateFrame_11ARG(CMD2Wait, BytesBuff, LndxSOH, LndxEOT, CMDFound, Arg1, Arg2, Arg3, Arg4, Arg5, Arg6, Arg7, Arg8, Arg9, Arg10, Arg11, NumArg, ERROUT)
