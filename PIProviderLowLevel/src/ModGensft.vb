@@ -102,7 +102,7 @@ Module ModGenSft
 			DataBytes(0) = 0
 			r = 1
 			glcRetry4Cmd = 3
-			ProvResponse = ProtPI_SendCMD(224, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
+			ProvResponse = ProtPI_SendCMD(lcc_CMD_START_END_PROG, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
 			glcRetry4Cmd = 3
 			If ProvResponse <> -1 Then Err.Raise(10001, , ERROUT)
 
@@ -117,7 +117,7 @@ Module ModGenSft
 			DataBytes(1) = 0
 			DataBytes(0) = 0
 			r = 1
-			ProvResponse = ProtPI_SendCMD(224, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
+			ProvResponse = ProtPI_SendCMD(lcc_CMD_START_END_PROG, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
 			If ProvResponse <> -1 Then Err.Raise(10001, , ERROUT)
 
 			'Cancellazione memoria 
@@ -194,7 +194,7 @@ Module ModGenSft
 					tempX = CInt((tempX / &H10000) * 0.8)
 					tempX = tempX + 10
 					r = 4
-					ProvResponse = ProtPI_SendCMD(231, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, tempX)
+					ProvResponse = ProtPI_SendCMD(lcc_CMD_DEL_GRAFICA, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, tempX)
 					If ProvResponse <> -1 Then Err.Raise(10001, , ERROUT)
 
 					' Text has a second range, erased straight after the first and only when the
@@ -238,7 +238,7 @@ Module ModGenSft
 							tempX = CInt((tempX / &H10000) * 0.8)
 							tempX = tempX + 10
 							r = 4
-							ProvResponse = ProtPI_SendCMD(231, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, tempX)
+							ProvResponse = ProtPI_SendCMD(lcc_CMD_DEL_GRAFICA, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, tempX)
 							If ProvResponse <> -1 Then Err.Raise(10001, , ERROUT)
 
 					End Select
@@ -328,7 +328,7 @@ Module ModGenSft
 							Case 3
 								ins2log("Sending images")
 						End Select
-						ProvResponse = ProtPI_SendCMD(45, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
+						ProvResponse = ProtPI_SendCMD(lcc_CMD_MEM_GRAFICA, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
 
 
 						'aggiorno progressbar USA RaiseEvent per notificare alla classe esterna
@@ -359,14 +359,14 @@ Module ModGenSft
 			'Chiudura invio risorse 
 			'----1=Clear,0=idle
 			ins2log("Chiusura invio risorse")
-			' Same command 224 as the opening, but with DataBytes(1) set to 1.
+			' Same command as the opening, but with DataBytes(1) set to 1.
 			ReDim DataBytes(3)
 			DataBytes(3) = 11
 			DataBytes(2) = 0
 			DataBytes(1) = 1
 			DataBytes(0) = 0
 			r = 1
-			ProvResponse = ProtPI_SendCMD(224, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
+			ProvResponse = ProtPI_SendCMD(lcc_CMD_START_END_PROG, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
 			If ProvResponse <> -1 Then Err.Raise(10001, , ERROUT)
 
 			' The closing command is sent again after returning to the base rate and waiting.
@@ -379,7 +379,7 @@ Module ModGenSft
 			DataBytes(1) = 1
 			DataBytes(0) = 0
 			r = 1
-			ProvResponse = ProtPI_SendCMD(224, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
+			ProvResponse = ProtPI_SendCMD(lcc_CMD_START_END_PROG, DataBytes, TimeOut, EndBytes, Toread, SendBytes, r, ResData, COMM, ERROUT, -1, 3)
 			If ProvResponse <> -1 Then Err.Raise(10001, , ERROUT)
 		Else
 			Err.Raise(10001, , ERROUT)

@@ -329,8 +329,8 @@ Public Class WrapperClass
         '------------------------------------------------------
 
         l_bytes_Data_Len = 0
-        ' &H65 is 101, the same object type request that ValidateObject sends.
-        lcvar = CInt(ProtPI_SendCMD(&H65, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
+        ' The same object type request that ValidateObject sends.
+        lcvar = CInt(ProtPI_SendCMD(lcc_CMD_ASK_INFO, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
                              l_bytes_Data_Len, l_bytes_AckChar, COMM, ERROUT, -1, 3))
         If lcvar = 0 Then Err.Raise(10001, , ERROUT)
 
@@ -342,9 +342,9 @@ Public Class WrapperClass
         Ins2Log("Waiting object type", False)
 
 
-        ' These ARG arrays are sent back with command &H25 below. Only ARG3 and ARG4 are
+        ' These ARG arrays are sent back with lcc_CMD_MEM_INFO below. Only ARG3 and ARG4 are
         ' overwritten in between.
-        lc_retVal = ProtPI_WaitCMD_11ARG(CByte(&HA5), l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
+        lc_retVal = ProtPI_WaitCMD_11ARG(lcc_CMD_RISP_INFO, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
                                             l_bytes_ARG4, l_bytes_ARG5, l_bytes_ARG6, l_bytes_ARG7, l_bytes_ARG8,
                                             l_bytes_ARG9, l_bytes_Data, l_bytes_Data_Len, l_bytes_AckChar,
                                             COMM, ERROUT)
@@ -394,7 +394,7 @@ Public Class WrapperClass
 
 
         l_bytes_Data_Len = 11
-        lcvar = CInt(ProtPI_SendCMD_11ARG(&H25, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
+        lcvar = CInt(ProtPI_SendCMD_11ARG(lcc_CMD_MEM_INFO, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
                                           l_bytes_ARG4, l_bytes_ARG5, l_bytes_ARG6, l_bytes_ARG7, l_bytes_ARG8,
                                           l_bytes_ARG9, l_bytes_Data, l_bytes_Data_Len, l_bytes_AckChar,
                                           COMM, ERROUT, -1))
@@ -459,13 +459,13 @@ end_FireCmdDWNWrapper:
 
             'VALIDATE CONTROLLER TYPE   ----------d
             Ins2Log("Requesting object type ...", False)
-            RetVal = ProtPI_SendCMD(101, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
+            RetVal = ProtPI_SendCMD(lcc_CMD_ASK_INFO, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
                                     l_bytes_Data_Len, l_bytes_AckChar, COMM, ERROUT, -1, 3)
             ExVal = CInt(RetVal)
             If ExVal = -1 Then
                 Ins2Log("Waiting object type ...", False)
                 Dim l_bytes_AckCMD(3) As Byte
-                RetVal = ProtPI_WaitCMD_11ARG(&HA5, l_bytes_AckCMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
+                RetVal = ProtPI_WaitCMD_11ARG(lcc_CMD_RISP_INFO, l_bytes_AckCMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
                                               l_bytes_ARG4, l_bytes_ARG5, l_bytes_ARG6, l_bytes_ARG7, l_bytes_ARG8,
                                               l_bytes_ARG9, l_bytes_AckType, l_bytes_Data_Len, l_bytes_AckChar,
                                               COMM, ERROUT)
@@ -588,7 +588,7 @@ end_FireCmdDWNWrapper:
                                 l_bytes_CMD(3) = &H8
                                 l_bytes_Data_Len = 1
                                 Ins2Log("Sending update mode request", False)
-                                RetVal = ProtPI_SendCMD(&HE0, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
+                                RetVal = ProtPI_SendCMD(lcc_CMD_START_END_PROG, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3,
                                                         l_bytes_ARG4, l_bytes_Data_Len, l_bytes_AckChar, COMM,
                                                         ERROUT, -1, 3)
                                 ExVal = CInt(RetVal)
@@ -655,7 +655,7 @@ end_validate_objects:
             l_bytes_CMD(1) = 0
             l_bytes_CMD(0) = 0
             l_bytes_Data_Len = 1
-            RetVal = ProtPI_SendCMD(&HE0, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
+            RetVal = ProtPI_SendCMD(lcc_CMD_START_END_PROG, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
                                     l_bytes_Data_Len, l_bytes_AckChar, COMM, ERROUT, -1, 3)
             ExVal = CInt(RetVal)
             If ExVal = -1 Then
@@ -758,7 +758,7 @@ end_validate_objects:
                 l_bytes_CMD(0) = 0
 
                 l_bytes_Data_Len = 1
-                RetVal = ProtPI_SendCMD(&HE0, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
+                RetVal = ProtPI_SendCMD(lcc_CMD_START_END_PROG, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
                                         l_bytes_Data_Len, l_bytes_AckChar, COMM, ERROUT, -1, 3)
                 ExVal = CInt(RetVal)
                 If Not ExVal = -1 Then lcUnicaSessione = False
@@ -807,7 +807,7 @@ end_validate_objects:
             l_bytes_CMD(0) = 0
 
             l_bytes_Data_Len = 1
-            RetVal = ProtPI_SendCMD(&HE0, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
+            RetVal = ProtPI_SendCMD(lcc_CMD_START_END_PROG, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
                                     l_bytes_Data_Len, l_bytes_AckChar, COMM, ERROUT, -1, 3)
             ExVal = CInt(RetVal)
 
@@ -885,7 +885,7 @@ end_validate_objects:
                                 Next
 
                                 l_bytes_Data_Len = 2
-                                RetVal = ProtPI_SendCMD(&H2C, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2,
+                                RetVal = ProtPI_SendCMD(lcc_CMD_MEM_FPGA, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2,
                                                         l_bytes_ARG3, l_bytes_ARG4, l_bytes_Data_Len,
                                                         l_bytes_AckChar, COMM, ERROUT, -1, 4)
                                 ExVal = CInt(RetVal)
@@ -928,7 +928,7 @@ end_validate_objects:
                 l_bytes_CMD(0) = 0
 
                 l_bytes_Data_Len = 1
-                RetVal = ProtPI_SendCMD(&HE0, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
+                RetVal = ProtPI_SendCMD(lcc_CMD_START_END_PROG, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
                                         l_bytes_Data_Len, l_bytes_AckChar, COMM, ERROUT, -1, 3)
                 ExVal = CInt(RetVal)
                 If ExVal <> -1 Then
@@ -1016,7 +1016,7 @@ end_validate_objects:
 
             l_bytes_Data_Len = 1
             Ins2Log("Sending update mode request", True)
-            RetVal = ProtPI_SendCMD(&HE0, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
+            RetVal = ProtPI_SendCMD(lcc_CMD_START_END_PROG, l_bytes_CMD, l_bytes_ARG1, l_bytes_ARG2, l_bytes_ARG3, l_bytes_ARG4,
                                     l_bytes_Data_Len, l_bytes_AckChar, COMM, ERROUT, -1, 3)
             ExVal = CInt(RetVal)
             If ExVal = -1 Then
