@@ -451,9 +451,9 @@ end_FireCmdDWNWrapper:
         ScriptValue_ProgVersMatch = 0
         'apro la porta
         Ins2Log("Opening port ", False)
-        ' CBool then CInt turns True into -1 and False into 0, which is why -1 is the success test
+        ' CInt turns True into -1 and False into 0, which is why -1 is the success test
         ' throughout this class.
-        RetVal = CBool(ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT))
+        RetVal = ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT)
         ExVal = CInt(RetVal)
         If ExVal = -1 Then
 
@@ -620,7 +620,7 @@ end_FireCmdDWNWrapper:
         End If
 end_validate_objects:
         'chiudo la porta
-        RetVal = CBool(ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP))
+        RetVal = ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP)
         ExVal = CInt(RetVal)
         ValidateObject = ScriptValue_ProgVersMatch
     End Function
@@ -644,7 +644,7 @@ end_validate_objects:
         Dim lcUnicaSessione As Boolean
 
         Ins2Log("Opening port ...", False)
-        RetVal = CBool(ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT))
+        RetVal = ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT)
         ExVal = CInt(RetVal)
 
         If ExVal = -1 Then
@@ -724,7 +724,7 @@ end_validate_objects:
                                             lc_tmp = lckk + 2
                                             lcFileDas = Byte2HEX(lcdatatx, LBound(lcdatatx), UBound(lcdatatx), 0)
                                             Ins2Log("TX<-" & lcFileDas, False)
-                                            RetVal = CBool(ProtPI_SendCMDFREE(lcdatatx, l_bytes_AckChar, COMM, ERROUT))
+                                            RetVal = ProtPI_SendCMDFREE(lcdatatx, l_bytes_AckChar, COMM, ERROUT)
                                             ExVal = CInt(RetVal)
                                             lcNrolineee = lcNrolineee + 1
                                             If lcNrolineee <= pbr1_Maximum Then
@@ -764,7 +764,7 @@ end_validate_objects:
                 If Not ExVal = -1 Then lcUnicaSessione = False
             End If
         End If
-        RetVal = CBool(ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP))
+        RetVal = ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP)
         ExVal = CInt(RetVal)
         SendAltro = lcUnicaSessione
         Exit Function
@@ -795,7 +795,7 @@ end_validate_objects:
         Dim lcFileDasLoop As Integer
         Dim lcUnicaSessione As Boolean
         Ins2Log("opening port ...", False)
-        RetVal = CBool(ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT))
+        RetVal = ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT)
         ExVal = CInt(RetVal)
         If ExVal = -1 Then
             Ins2Log("Opening data FPGA send", False)
@@ -937,7 +937,7 @@ end_validate_objects:
 
             End If
         End If
-        RetVal = CBool(ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP))
+        RetVal = ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP)
         ExVal = CInt(RetVal)
         SendFPGA = lcUnicaSessione
 
@@ -1005,7 +1005,7 @@ end_validate_objects:
         Dim l_bytes_AckChar() As Byte = Nothing
 
         Ins2Log("Opening port ", False)
-        RetVal = CBool(ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT))
+        RetVal = ProtPI_OpenPort(CShort(ComPort), COMM, ERROUT)
         ExVal = CInt(RetVal)
         If ExVal = -1 Then
             ReDim l_bytes_CMD(3)
@@ -1026,7 +1026,7 @@ end_validate_objects:
             SetDeviceBootMode = 1
         End If
 
-        RetVal = CBool(ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP))
+        RetVal = ProtPI_ClosePort(CShort(ComPort), COMM, ERROUTTMP)
         ExVal = CInt(RetVal)
 
     End Function
