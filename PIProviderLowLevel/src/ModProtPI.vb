@@ -679,8 +679,7 @@ ErrHand:
             ' An open port is drained and closed first, so the settings below apply to a fresh
             ' open. Whatever was pending is read and thrown away.
             If COMMObj.IsOpen Then
-                Dim BuffStr As String = COMMObj.ReadExisting()
-                BuffStr = ""
+                COMMObj.ReadExisting()
                 COMMObj.Close()
             End If
             COMMObj.DataBits = 8
@@ -3299,8 +3298,7 @@ ErrHand:
         Try
             Ins2Log("rtsenable opening COM" & ComPort, False)
             If COMMObj.IsOpen Then
-                Dim BuffStr As String = COMMObj.ReadExisting()
-                BuffStr = ""
+                COMMObj.ReadExisting()
                 COMMObj.Close()
             End If
             COMMObj.DataBits = 8
