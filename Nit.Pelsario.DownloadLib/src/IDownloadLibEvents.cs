@@ -12,8 +12,8 @@ namespace Nit.Pelsario.DownloadLib
 	public interface IDownloadLibEvents
 	{
 		[DispId(1)]
-		void OnDownloadState();
+		void OnDownloadState(Downloader.DownloadState downloadState, ExecSessionInfo session, String msg);
 		[DispId(2)]
-		void OnDownloadError();
+		void OnDownloadError(Downloader.DownloadError downloadError, ExecSessionInfo session, String msg, String exMsg);
 	}
 }

@@ -99,7 +99,7 @@ namespace Nit.Pelsario.DownloadLib
 			}
 		}
 
-		public event Nit.Pelsario.DownloadLib.Downloader.OnDownloadErrorEventHandler OnDowloadError
+		public event Nit.Pelsario.DownloadLib.Downloader.OnDownloadErrorEventHandler OnDownloadError
 		{
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			add

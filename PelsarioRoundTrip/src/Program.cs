@@ -35,7 +35,7 @@ namespace PelsarioRoundTrip
                 if (state == Downloader.DownloadState.Completed)
                     downloaded.Set();
             };
-            downloader.OnDowloadError += (error, info, message, detail) => Console.WriteLine("Download error {0}: {1} {2}", error, message, detail);
+            downloader.OnDownloadError += (error, info, message, detail) => Console.WriteLine("Download error {0}: {1} {2}", error, message, detail);
             downloader.Execute(ref core);
             downloaded.WaitOne(30000);
 

@@ -49,7 +49,7 @@ namespace Nit.Pelsario.DownloadLib.Tests
                 if (state == Downloader.DownloadState.Completed)
                     _completed.Set();
             };
-            downloader.OnDowloadError += (error, info, msg, exMsg) => _events.Enqueue(error.ToString());
+            downloader.OnDownloadError += (error, info, msg, exMsg) => _events.Enqueue(error.ToString());
 
             downloader.Execute(ref _core);
 

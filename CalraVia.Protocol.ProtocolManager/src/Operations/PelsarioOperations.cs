@@ -129,7 +129,7 @@ namespace CalraVia.Protocol.ProtocolManager.Operations
                     }
                     manager.Report(message);
                 };
-                downloader.OnDowloadError += (downloadError, info, message, detail) =>
+                downloader.OnDownloadError += (downloadError, info, message, detail) =>
                 {
                     lock (errors)
                     {
