@@ -84,6 +84,8 @@ namespace Nit.Pelsario.Comm.Command
 			Language		msg;
 			
 			msg 		= new Language();
+			msg.FieldFT	= FieldFT;
+			msg.FieldFC	= (FieldFC != null) ? (byte[])FieldFC.Clone() : null;
 
 			// deep copy
 			byte[]	data;

@@ -29,5 +29,14 @@ namespace Nit.Pelsario.Comm.CommandManager.Tests
 
             Assert.Equal(name, message.ToString());
         }
+
+        /// <summary>Core keeps a clone of each message it sends: the clone must give the same frame.</summary>
+        [Fact]
+        public void LanguageCloneGivesTheSameFrame()
+        {
+            IMessage message = new Language { FieldFT = 0x7D, FieldFC = new byte[] { 0x61 }, FieldPD = new byte[] { 1 }, FieldINFO = new byte[] { 3 } };
+
+            Assert.Equal(message.ToByteArray(), message.Clone().ToByteArray());
+        }
     }
 }
