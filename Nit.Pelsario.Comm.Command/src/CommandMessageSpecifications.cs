@@ -690,7 +690,7 @@ namespace Nit.Pelsario.Comm.Command
         public ushort AbsIndex;
         [DispId(42)]
         public ushort Function;
-        [DispId(42)]
+        [DispId(57)]
         public double Arguments;
         [DispId(43)]
         public ushort TextIndex;
